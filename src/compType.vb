@@ -1,0 +1,4 @@
+Option Strict On
+Option Explicit On
+
+Imports System.Runtime.CompilerServices

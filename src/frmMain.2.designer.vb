@@ -1,0 +1,54 @@
+Partial Class frmMain
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents menuCopyToClipboard As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuFindEcuQuick As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuSystemInfo As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuPwmTable As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menu2DGraph As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menu3dGraph As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuEthernetSetup As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents Timer3 As System.Windows.Forms.Timer
+    Friend WithEvents myImageList As System.Windows.Forms.ImageList
+    Friend WithEvents ToolStripLabel1 As System.Windows.Forms.ToolStripLabel
+    Friend WithEvents menuSetupLight As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuDigitalNames As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuCloseCurrentWindow As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuDebug As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuStatus1 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuDisplay0 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuDisplay1 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuDisplay2 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuTuningSlider As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator23 As ToolStripSeparator
+    Friend WithEvents menuPrintClipBoard As ToolStripMenuItem
+    Friend WithEvents PrintDocument1 As System.Drawing.Printing.PrintDocument
+    Friend WithEvents PrintDialog1 As System.Windows.Forms.PrintDialog
+    Friend WithEvents menuHelpChm As ToolStripMenuItem
+    Friend WithEvents menuLaunchControl As ToolStripMenuItem
+    Friend WithEvents ToolStripAfrText As MyToolStripTextBox
+    Friend WithEvents menuResetStartup As ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator28 As ToolStripSeparator
+    Friend WithEvents ToolStripAfrLabel As ToolStripLabel
+    Friend WithEvents toolStripGradientButton As ToolStripButton
+    Friend WithEvents TuningSliderButton As ToolStripButton
+    Friend WithEvents menuChargeTime As ToolStripMenuItem
+    Friend WithEvents menuReBoot As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuIgnitionComp As ToolStripMenuItem
+    Friend WithEvents menuOpenIgnitionTable As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuImportFromDataAcq As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripButton2 As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripSeparator29 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripSeparator30 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents menuViewer As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuSpecialDiagnostics As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuRelayOutputs As ToolStripMenuItem
+    Friend WithEvents menuStartingComp As ToolStripMenuItem
+    Friend WithEvents menuUserComp1 As ToolStripMenuItem
+    Friend WithEvents menuUserComp2 As ToolStripMenuItem
+    Friend WithEvents menuUserComp3 As ToolStripMenuItem
+    Friend WithEvents menuDisplayLast As ToolStripMenuItem
+    Friend WithEvents menuGetHelp As ToolStripMenuItem
+    Friend WithEvents menuPinout As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuCanBus As System.Windows.Forms.ToolStripMenuItem
+End Class

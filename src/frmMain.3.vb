@@ -1,0 +1,7 @@
+Imports VB = Microsoft.VisualBasic
+
+
+Partial Public Class frmMain
+    Inherits System.Windows.Forms.Form
+
+End Class
