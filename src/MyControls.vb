@@ -284,3 +284,51 @@ Public Class MyDataGridView
     End Sub
 
 End Class
+
+''' <summary>
+''' The table grid of the setup windows: MyDataGridView's editing and Escape flag, with headers
+''' that show the column index and, in the row header, the unit of MyTypeFlag (0 %, 3 RPM, 4 psi,
+''' 5 kPa, 7 g/rev).
+''' </summary>
+Public Class MyOtherDataGridView
+    Inherits MyDataGridView
+
+    Public Property MyTypeFlag As Integer
+    Public Property MyUnitFlag As Integer
+
+    Protected Overrides Sub OnCellPainting(e As DataGridViewCellPaintingEventArgs)
+        Dim headerText As String = Nothing
+        If e.RowIndex = -1 And e.ColumnIndex >= 0 Then
+            headerText = e.ColumnIndex.ToString
+        ElseIf e.ColumnIndex = -1 And e.RowIndex >= 0 Then
+            Select Case MyTypeFlag
+                Case 0
+                    headerText = "%"
+                Case 3
+                    headerText = "RPM"
+                Case 4
+                    headerText = "psi"
+                Case 5
+                    headerText = "kPa"
+                Case 7
+                    headerText = "g/rev"
+                Case Else
+                    headerText = ""
+            End Select
+        End If
+        If headerText Is Nothing Then
+            ' Data cells and the corner cell paint as in MyDataGridView.
+            MyBase.OnCellPainting(e)
+            Return
+        End If
+        Dim myFormat As New StringFormat
+        myFormat.Alignment = StringAlignment.Center
+        myFormat.LineAlignment = StringAlignment.Center
+        e.Graphics.FillRectangle(New SolidBrush(e.CellStyle.BackColor), e.CellBounds)
+        e.Graphics.DrawLine(New Pen(Me.GridColor), e.CellBounds.Left, e.CellBounds.Bottom - 1, e.CellBounds.Right - 1, e.CellBounds.Bottom - 1)
+        e.Graphics.DrawLine(New Pen(Me.GridColor), e.CellBounds.Right - 1, e.CellBounds.Top, e.CellBounds.Right - 1, e.CellBounds.Bottom)
+        e.Graphics.DrawString(headerText, e.CellStyle.Font, New SolidBrush(Me.RowHeadersDefaultCellStyle.ForeColor), e.CellBounds, myFormat)
+        e.Handled = True
+    End Sub
+
+End Class

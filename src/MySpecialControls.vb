@@ -63,6 +63,35 @@ Public Class MyToolStripButton
 
 End Class
 
+''' <summary>
+''' A check box on a tool strip. CheckedChanged is raised for every change of Checked, the ones
+''' made by code included.
+''' </summary>
+Public Class MyToolStripCheckBox
+    Inherits ToolStripControlHost
+
+    Public Event CheckedChanged As EventHandler
+
+    Public Sub New()
+        MyBase.New(New CheckBox)
+        AddHandler CType(Control, CheckBox).CheckedChanged, AddressOf CheckBoxCheckedChanged
+    End Sub
+
+    Public Property Checked As Boolean
+        Get
+            Return CType(Control, CheckBox).Checked
+        End Get
+        Set(value As Boolean)
+            CType(Control, CheckBox).Checked = value
+        End Set
+    End Property
+
+    Private Sub CheckBoxCheckedChanged(sender As Object, e As EventArgs)
+        RaiseEvent CheckedChanged(Me, e)
+    End Sub
+
+End Class
+
 Public Class MyToolStripTextBox
     Inherits ToolStripTextBox
 
@@ -208,7 +237,7 @@ Public Class MyTextBox
         Else
 
             'Escape has been pressed, reset displayed value to value stored
-            If e.KeyChar = ControlChars.Esc Then
+            If e.KeyChar = ChrW(Keys.Escape) Then
                 ' Escape is not marked handled, so the base handler still receives it after the
                 ' text is reset.
                 Me.Text = Format(Me.myValue, Me.myFormat)

@@ -218,7 +218,7 @@ Public Class frm3dPlot
         ' For the comp tables, dimension 2 of the array becomes the x axis and dimension 1 the y
         ' axis; zData is filled transposed below. compWindowNumber becomes 0 or 1.
         Select Case dataTypeFlag
-            Case FT.GRAPH
+            Case GRAPH_TYPE
                 Select Case frmGlobal.windowWithFocus
                     Case 46 To 47
                         ReDim xData(UBound(frmGlobal.engineData.comp(0).array, 2))
@@ -235,7 +235,7 @@ Public Class frm3dPlot
 
         End Select
 
-        ' For FT.GRAPH with any window other than 46 or 47 the arrays were never dimensioned, so
+        ' For GRAPH_TYPE with any window other than 46 or 47 the arrays were never dimensioned, so
         ' UBound throws and the catch falls back to a single zero point.
         Try
             iMax = UBound(xData)
@@ -256,7 +256,7 @@ Public Class frm3dPlot
 
         ' based on the type, decide what to do
         Select Case dataTypeFlag
-            Case FT.IGNITION
+            Case IGNITION_TYPE
                 ' Byte counters: iMax and jMax must stay at or below 255 or CByte overflows. A
                 ' freshly ReDim'd array is all zeros, so any table not filled below plots flat.
                 For i = 0 To CByte(iMax)
@@ -275,7 +275,7 @@ Public Class frm3dPlot
                         zData(i, j) = frmGlobal.arrayData.ignition.raw(i, CInt(frmGlobal.LOAD_INDEX_MAX - j))
                     Next
                 Next
-            Case FT.LAMBDA_D
+            Case LAMBDA_DESIRED_TYPE
                 For i = 0 To CByte(iMax)
                     xData(i) = frmGlobal.arrayData.rpmArray(i)
                 Next
@@ -284,7 +284,7 @@ Public Class frm3dPlot
                     yData(j) = frmGlobal.arrayData.loadArray(j)
                 Next
 
-            Case FT.LAMBDA_CL
+            Case LAMBDA_CORRECTION_TYPE
                 For i = 0 To CByte(iMax)
                     xData(i) = frmGlobal.arrayData.rpmArray(i)
                 Next
@@ -293,7 +293,7 @@ Public Class frm3dPlot
                     yData(j) = frmGlobal.arrayData.loadArray(j)
                 Next
 
-            Case FT.GRAPH
+            Case GRAPH_TYPE
                 Select Case frmGlobal.windowWithFocus
                     Case 46, 47
                         For i = 0 To CByte(iMax)
@@ -567,38 +567,38 @@ Public Class frm3dPlot
         Me.BackColor = Color.Black
 
         ' Stores the view for this table type so the next window of the same type opens with it.
-        ' Angles are narrowed to Single. FT.GRAPH does not store the marker flag, and Load always
+        ' Angles are narrowed to Single. GRAPH_TYPE does not store the marker flag, and Load always
         ' turns markers off for it.
         Select Case dataTypeFlag
-            Case FT.FUEL
+            Case FUEL_TYPE
                 frmGlobal.zoomAxisFuel = zoomAxis
                 frmGlobal.zoomFrameFuel = zoomFrame
                 frmGlobal.xRotationAngleFuel = CSng(xRotationAngle)
                 frmGlobal.yRotationAngleFuel = CSng(yRotationAngle)
                 frmGlobal.zRotationAngleFuel = CSng(zRotationAngle)
                 frmGlobal.showMarkerFlagFuel = showMarkerColorsFlag
-            Case FT.IGNITION
+            Case IGNITION_TYPE
                 frmGlobal.zoomAxisIgnition = zoomAxis
                 frmGlobal.zoomFrameIgnition = zoomFrame
                 frmGlobal.xRotationAngleIgnition = CSng(xRotationAngle)
                 frmGlobal.yRotationAngleIgnition = CSng(yRotationAngle)
                 frmGlobal.zRotationAngleIgnition = CSng(zRotationAngle)
                 frmGlobal.showMarkerFlagIgnition = showMarkerColorsFlag
-            Case FT.LAMBDA_CL
+            Case LAMBDA_CORRECTION_TYPE
                 frmGlobal.zoomAxisLambdaCorrection = zoomAxis
                 frmGlobal.zoomFrameLambdaCorrection = zoomFrame
                 frmGlobal.xRotationAngleLambdaCorrection = CSng(xRotationAngle)
                 frmGlobal.yRotationAngleLambdaCorrection = CSng(yRotationAngle)
                 frmGlobal.zRotationAngleLambdaCorrection = CSng(zRotationAngle)
                 frmGlobal.showMarkerFlagLambdaCorrection = showMarkerColorsFlag
-            Case FT.LAMBDA_D
+            Case LAMBDA_DESIRED_TYPE
                 frmGlobal.zoomAxisLambdaDesired = zoomAxis
                 frmGlobal.zoomFrameLambdaDesired = zoomFrame
                 frmGlobal.xRotationAngleLambdaDesired = CSng(xRotationAngle)
                 frmGlobal.yRotationAngleLambdaDesired = CSng(yRotationAngle)
                 frmGlobal.zRotationAngleLambdaDesired = CSng(zRotationAngle)
                 frmGlobal.showMarkerFlagLambdaDesired = showMarkerColorsFlag
-            Case FT.GRAPH
+            Case GRAPH_TYPE
                 frmGlobal.zoomAxisGraph = zoomAxis
                 frmGlobal.zoomFrameGraph = zoomFrame
                 frmGlobal.xRotationAngleGraph = CSng(xRotationAngle)
@@ -703,35 +703,35 @@ Public Class frm3dPlot
         zoomFrame = 1
 
         Select Case dataTypeFlag
-            Case FT.FUEL
+            Case FUEL_TYPE
                 zoomAxis = frmGlobal.zoomAxisFuel
                 zoomFrame = frmGlobal.zoomFrameFuel
                 xRotationAngle = frmGlobal.xRotationAngleFuel
                 yRotationAngle = frmGlobal.yRotationAngleFuel
                 zRotationAngle = frmGlobal.zRotationAngleFuel
                 showMarkerColorsFlag = frmGlobal.showMarkerFlagFuel
-            Case FT.IGNITION
+            Case IGNITION_TYPE
                 zoomAxis = frmGlobal.zoomAxisIgnition
                 zoomFrame = frmGlobal.zoomFrameIgnition
                 xRotationAngle = frmGlobal.xRotationAngleIgnition
                 yRotationAngle = frmGlobal.yRotationAngleIgnition
                 zRotationAngle = frmGlobal.zRotationAngleIgnition
                 showMarkerColorsFlag = frmGlobal.showMarkerFlagIgnition
-            Case FT.LAMBDA_CL
+            Case LAMBDA_CORRECTION_TYPE
                 zoomAxis = frmGlobal.zoomAxisLambdaCorrection
                 zoomFrame = frmGlobal.zoomFrameLambdaCorrection
                 xRotationAngle = frmGlobal.xRotationAngleLambdaCorrection
                 yRotationAngle = frmGlobal.yRotationAngleLambdaCorrection
                 zRotationAngle = frmGlobal.zRotationAngleLambdaCorrection
                 showMarkerColorsFlag = frmGlobal.showMarkerFlagLambdaCorrection
-            Case FT.LAMBDA_D
+            Case LAMBDA_DESIRED_TYPE
                 zoomAxis = frmGlobal.zoomAxisLambdaDesired
                 zoomFrame = frmGlobal.zoomFrameLambdaDesired
                 xRotationAngle = frmGlobal.xRotationAngleLambdaDesired
                 yRotationAngle = frmGlobal.yRotationAngleLambdaDesired
                 zRotationAngle = frmGlobal.zRotationAngleLambdaDesired
                 showMarkerColorsFlag = frmGlobal.showMarkerFlagLambdaDesired
-            Case FT.GRAPH
+            Case GRAPH_TYPE
                 zoomAxis = frmGlobal.zoomAxisGraph
                 zoomFrame = frmGlobal.zoomFrameGraph
                 xRotationAngle = frmGlobal.xRotationAngleGraph
@@ -815,7 +815,7 @@ Public Class frm3dPlot
                     x1 = Points(i, j).Trans(0)
                     y1 = Points(i, j).Trans(1)
                     Select Case dataTypeFlag
-                        Case FT.IGNITION
+                        Case IGNITION_TYPE
                             If frmMain.frmIgnitionGrid.Visible = True Then
                                 ' When the grid is visible its cell colours are used; otherwise
                                 ' the stored background colours are used. The row is flipped the
@@ -918,7 +918,7 @@ Public Class frm3dPlot
         End Select
 
         Select Case dataTypeFlag
-            Case FT.IGNITION
+            Case IGNITION_TYPE
                 If frmMain.frmIgnitionGrid.Visible = True Then
 
                     'add a blue dot to the current selected pointer
@@ -939,7 +939,7 @@ Public Class frm3dPlot
                         graph.DrawEllipse(bluePen, x1 - 5, y1 - 5, 10, 10)
                     End If
                 End If
-            Case FT.GRAPH
+            Case GRAPH_TYPE
 
             Case Else
                 Debug.Print("fix this")
@@ -998,7 +998,7 @@ Public Class frm3dPlot
         Label4.Font = New Font("Arial", CSng(fontSize8), FontStyle.Regular)
         Label1.Font = New Font("Arial", CSng(fontSize8), FontStyle.Regular)
 
-        ' DrawSurface calls setupLables again, because the FT.GRAPH texts depend on
+        ' DrawSurface calls setupLables again, because the GRAPH_TYPE texts depend on
         ' windowWithFocus at that moment.
         setupLables()
 
@@ -1007,7 +1007,7 @@ Public Class frm3dPlot
     End Sub
 
     Private Sub setupEmptyDisplay()
-        If dataTypeFlag = FT.GRAPH Then
+        If dataTypeFlag = GRAPH_TYPE Then
             If frmGlobal.ignitionOnlyFlag = True Then
                 Label1.Text = "This window plots 3D parameters" & vbCrLf &
                     "that are selected. These include:" & vbCrLf &
@@ -1035,7 +1035,7 @@ Public Class frm3dPlot
 
     Sub setupLables()
         Select Case dataTypeFlag
-            Case FT.FUEL
+            Case FUEL_TYPE
                 Label1.Font = New Font("Arial", CSng(fontSize12), FontStyle.Regular)
                 Label1.Text = "Fuel Table"
                 ' WindowNumber picks this form's slot in saveWindow. It must be set before
@@ -1045,7 +1045,7 @@ Public Class frm3dPlot
                 Label3.Text = "Load"
                 Label4.Text = "Arrow keys to rotate view." & vbCrLf &
                 "Right click for options."
-            Case FT.IGNITION
+            Case IGNITION_TYPE
                 Label1.Font = New Font("Arial", CSng(fontSize12), FontStyle.Regular)
                 Label1.Text = "Ignition Table"
                 WindowNumber = 6
@@ -1058,7 +1058,7 @@ Public Class frm3dPlot
 
                 Label4.Text = "Arrow keys to rotate view." & vbCrLf &
                 "Right click for options."
-            Case FT.LAMBDA_CL
+            Case LAMBDA_CORRECTION_TYPE
                 Label1.Font = New Font("Arial", CSng(fontSize12), FontStyle.Regular)
                 Label1.Text = "Long Term Factor Table"
                 WindowNumber = 29
@@ -1066,7 +1066,7 @@ Public Class frm3dPlot
                 Label3.Text = "Load"
                 Label4.Text = "Arrow keys to rotate view." & vbCrLf &
                 "Right click for options."
-            Case FT.LAMBDA_D
+            Case LAMBDA_DESIRED_TYPE
                 Label1.Font = New Font("Arial", CSng(fontSize12), FontStyle.Regular)
                 Label1.Text = "Target Lambda Table"
                 WindowNumber = 28
@@ -1075,8 +1075,8 @@ Public Class frm3dPlot
                 Label4.Text = "Arrow keys to rotate view." & vbCrLf &
                 "Right click for options."
 
-            Case FT.GRAPH
-                ' All FT.GRAPH windows share slot 57. A focus other than 46 or 47 leaves the
+            Case GRAPH_TYPE
+                ' All GRAPH_TYPE windows share slot 57. A focus other than 46 or 47 leaves the
                 ' labels as they were.
                 WindowNumber = 57
                 Select Case frmGlobal.windowWithFocus

@@ -60,7 +60,7 @@ Public Class frmChargeTime
     Private Const DATA_ROW_RPM As Integer = 0
     Private Const DATA_ROW_VOLT As Integer = 1
     Private Const DATA_ROW_CHARGE_TIME As Integer = 2
-    Private dataGrid As simpleGrid
+    Private dataGrid As statusGrid
 
 
     Public Sub New()
@@ -69,7 +69,7 @@ Public Class frmChargeTime
         InitializeComponent()
 
         Text = "Charge Time"
-        windowNumber = myWindowNumber.chargeTime
+        windowNumber = frmChargeTimeWindowNumber
 
         setupFlag = True
         ' The grids must exist before Load, because frm_Load calls loadData, which indexes them.
@@ -381,7 +381,7 @@ Public Class frmChargeTime
         afButton(1).Location = New Point(afButton(0).Right + 20, afButton(0).Top)
 
         'live data grid
-        dataGrid = New simpleGrid
+        dataGrid = New statusGrid
         Me.Controls.Add(dataGrid)
         With dataGrid
             .RowCount = 3

@@ -26,7 +26,7 @@ Public Class frmCompA
     Private Const DATA_ROW_TEMP = 2
     Private Const DATA_ROW_LOAD = 3
 
-    Private dataGrid As simpleGrid
+    Private dataGrid As statusGrid
 
     Private tempFormat As String
     Private loadFormat As String
@@ -337,7 +337,7 @@ Public Class frmCompA
         tempGrid.ClearSelection()
         grid.ClearSelection()
 
-        dataGrid = New simpleGrid
+        dataGrid = New statusGrid
         Me.Controls.Add(dataGrid)
         With dataGrid
             .RowCount = 4

@@ -84,7 +84,7 @@ Public Class frmCompare
     Private filesAreDifferentFlag As Boolean
     Private unknownDifferenceCount As Integer
 
-    Private dataGrid As simpleGrid
+    Private dataGrid As statusGrid
     Private Sub frmFormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         If e.CloseReason = CloseReason.UserClosing Then
             ' Handle case
@@ -939,7 +939,7 @@ Public Class frmCompare
     End Sub
     Private Sub buildGrid()
 
-        dataGrid = New simpleGrid
+        dataGrid = New statusGrid
         Me.Controls.Add(dataGrid)
         With dataGrid
             ' 20 rows by 9 columns give three side-by-side groups of count, max and name.

@@ -23,7 +23,7 @@ Public Class frmDigitalInputModify
     Private ignFilter As MyComboBox
     Private ignFilterLabel As Label
     'data grid
-    Private dataGrid As simpleGrid
+    Private dataGrid As statusGrid
 
     'ignition cut
     Private cutFrame As MyFrameBox
@@ -255,7 +255,7 @@ Public Class frmDigitalInputModify
         End With
 
         'create data grid
-        dataGrid = New simpleGrid
+        dataGrid = New statusGrid
         Me.Controls.Add(dataGrid)
         With dataGrid
             ' Six rows of 24 plus 4 gives a height of 148. Two columns of 200 and 75, plus 1 each,

@@ -61,9 +61,9 @@ Module frmEthernet
 
         Select Case myIpPort
             Case 2
-                sendingUdpClient.Connect("169.254.112.101", 54323)
+                sendingUdpClient.Connect(My.Settings.EcuDirectAddress, 54323)
             Case 1
-                sendingUdpClient.Connect("255.255.255.255", 54323)
+                sendingUdpClient.Connect(My.Settings.EcuBroadcastAddress, 54323)
             Case Else
                 MsgBox("Unknown Port")
         End Select
@@ -90,7 +90,7 @@ Module frmEthernet
         Select Case myIpPort
             Case 2
                 Try
-                    sendingUdpClient.Connect("169.254.112.101", 54323)
+                    sendingUdpClient.Connect(My.Settings.EcuDirectAddress, 54323)
 
                 Catch ex As Exception
                     errorStatus = 10
@@ -98,7 +98,7 @@ Module frmEthernet
                 End Try
             Case 1
                 Try
-                    sendingUdpClient.Connect("255.255.255.255", 54323)
+                    sendingUdpClient.Connect(My.Settings.EcuBroadcastAddress, 54323)
                 Catch ex As Exception
                     errorStatus = 10
                     frmMain.myMsgBox("Connection Error - No Network Found" & vbNewLine & vbNewLine & ex.Message, myMsgBoxType.Critical)
@@ -114,7 +114,7 @@ Module frmEthernet
         ' A reply to a broadcast that carries the direct-link address is rejected as status 4, and
         ' the user is told to connect directly.
         If errorStatus = 1 And myIpPort = 1 Then
-            If destIpAddress = "169.254.112.101" Then errorStatus = 4
+            If destIpAddress = My.Settings.EcuDirectAddress Then errorStatus = 4
         End If
         '
         bootLoadModeFlag = False
@@ -338,7 +338,7 @@ Module frmEthernet
                 successFlag = True
             End If
 
-            NowTime = Timer
+            NowTime = Microsoft.VisualBasic.DateAndTime.Timer
 
 
             checkResult = 230
@@ -420,7 +420,7 @@ Module frmEthernet
 
             End If
 
-            TotalTime = Timer - NowTime
+            TotalTime = Microsoft.VisualBasic.DateAndTime.Timer - NowTime
 
             If passwordValidFlag = False Then
 
@@ -562,11 +562,11 @@ Module frmEthernet
             response = frmMain.myMsgBox("Search for ECU?", myMsgBoxType.FindEcu)
             If response = 3 Then
                 myIpPort = 2
-                sendingUdpClient.Connect("169.254.112.101", 54323)
+                sendingUdpClient.Connect(My.Settings.EcuDirectAddress, 54323)
             End If
             If response = 4 Then
                 myIpPort = 1
-                sendingUdpClient.Connect("255.255.255.255", 54323)
+                sendingUdpClient.Connect(My.Settings.EcuBroadcastAddress, 54323)
             End If
         End If
         If myIpPort Then
@@ -602,11 +602,11 @@ Module frmEthernet
             response = frmMain.myMsgBox("Search for ECU?", myMsgBoxType.FindEcu)
             If response = 3 Then
                 myIpPort = 2
-                sendingUdpClient.Connect("169.254.112.101", 54323)
+                sendingUdpClient.Connect(My.Settings.EcuDirectAddress, 54323)
             End If
             If response = 4 Then
                 myIpPort = 1
-                sendingUdpClient.Connect("255.255.255.255", 54323)
+                sendingUdpClient.Connect(My.Settings.EcuBroadcastAddress, 54323)
             End If
         End If
         If myIpPort Then
@@ -1543,24 +1543,24 @@ Module frmEthernet
         stop1 = UBound(arrayData.ignition.backgroundColor, 1)
         stop2 = UBound(arrayData.ignition.backgroundColor, 2)
 
-        tmp = encodeColorIndex(arrayData.ignition.backgroundColor(0, 0), activeArray.ignitionArray)
+        tmp = encodeColorIndex(arrayData.ignition.backgroundColor(0, 0), IGNITION_TYPE)
 
         ' Steps by 2 in both dimensions, one packed byte per block. On an odd-sized grid the last
         ' row or column leaves its missing partner bits at zero.
         For j = 0 To stop1 Step 2
             For interlaceCount = 0 To stop2 Step 2
-                tmp = encodeColorIndex(arrayData.ignition.backgroundColor(j, interlaceCount), activeArray.ignitionArray)
+                tmp = encodeColorIndex(arrayData.ignition.backgroundColor(j, interlaceCount), IGNITION_TYPE)
                 If (j + 1 <= stop1) Then tmp = CByte(tmp +
                                                      encodeColorIndex(arrayData.ignition.backgroundColor(j + 1,
-                                                     interlaceCount), activeArray.ignitionArray) * 4)
+                                                     interlaceCount), IGNITION_TYPE) * 4)
 
                 If (interlaceCount + 1 <= stop2) Then
                     tmp = CByte(tmp +
                                 encodeColorIndex(arrayData.ignition.backgroundColor(j,
-                                                 interlaceCount + 1), activeArray.ignitionArray) * 16)
+                                                 interlaceCount + 1), IGNITION_TYPE) * 16)
                     If (j + 1 <= stop1) Then tmp = CByte(tmp +
                                                          encodeColorIndex(arrayData.ignition.backgroundColor(j +
-                                                         1, interlaceCount + 1), activeArray.ignitionArray) * 64)
+                                                         1, interlaceCount + 1), IGNITION_TYPE) * 64)
 
                 End If
                 ' interlaceIndex starts at the Integer default of 0. Packed blocks are written
@@ -1615,7 +1615,7 @@ Module frmEthernet
                 ' decodeColorIndex takes the second-dimension index as its row and j as its
                 ' column. This matches the bit placement in encodeExtraArray, where an odd j
                 ' shifts by 4 and an odd k by 16.
-                arrayData.ignition.backgroundColor(j, interlaceCount) = decodeColorIndex(engineData.extraArray(interlaceindex), interlaceCount, j, activeArray.ignitionArray)
+                arrayData.ignition.backgroundColor(j, interlaceCount) = decodeColorIndex(engineData.extraArray(interlaceindex), interlaceCount, j, IGNITION_TYPE)
             Next
         Next
         '
@@ -1652,15 +1652,15 @@ Module frmEthernet
         result = 0
 
         Select Case arrayIndex
-            Case activeArray.fuelArray ' 1
+            Case FUEL_TYPE ' 1
                 For i = 0 To 3
                     If value = FuelArrayMarkerColor(i) Then result = CByte(i)
                 Next
-            Case activeArray.ignitionArray ' 2
+            Case IGNITION_TYPE ' 2
                 For i = 0 To 3
                     If value = IgnitionArrayMarkerColor(i) Then result = CByte(i)
                 Next
-            Case activeArray.desiredLambdaArray ' 3
+            Case LAMBDA_DESIRED_TYPE ' 3
                 For i = 0 To 3
                     If value = DesiredLambdaArrayMarkerColor(i) Then result = CByte(i)
                 Next
@@ -1698,11 +1698,11 @@ Module frmEthernet
         (colBit = 1)) Then lookup = CByte((value And 192) / 64)
 
         Select Case arrayIndex
-            Case activeArray.fuelArray
+            Case FUEL_TYPE
                 result = FuelArrayMarkerColor(lookup)
-            Case activeArray.ignitionArray
+            Case IGNITION_TYPE
                 result = IgnitionArrayMarkerColor(lookup)
-            Case activeArray.desiredLambdaArray
+            Case LAMBDA_DESIRED_TYPE
                 result = DesiredLambdaArrayMarkerColor(lookup)
             Case Else
                 Debug.Print("DecodeColorIndex error ")

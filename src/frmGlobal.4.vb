@@ -575,6 +575,18 @@ Partial Module frmGlobal
         saveWindow(frmEthernetSetupWindowNumber).width = 300
         saveWindow(frmEthernetSetupWindowNumber).height = 300
 
+        'relay window
+        saveWindow(frmRelayControlWindowNumber).top = 10
+        saveWindow(frmRelayControlWindowNumber).left = 10
+        saveWindow(frmRelayControlWindowNumber).width = 300
+        saveWindow(frmRelayControlWindowNumber).height = 300
+
+        'pinout window
+        saveWindow(frmPinoutWindowNumber).top = 10
+        saveWindow(frmPinoutWindowNumber).left = 10
+        saveWindow(frmPinoutWindowNumber).width = 600
+        saveWindow(frmPinoutWindowNumber).height = 500
+
         'comp map window
         saveWindow(frmCompMapWindowNumber).top = ETC_COMMAND_ERASE_BOOT_SECTOR
         saveWindow(frmCompMapWindowNumber).left = ETC_COMMAND_ERASE_BOOT_SECTOR

@@ -3,14 +3,6 @@ Imports System.Text
 
 Partial Module frmGlobal
 
-    ''' <summary>
-    ''' Byte arithmetic below also uses this constant as the plain number 256.
-    ''' </summary>
-    Public Const REV_LIMIT_BOOST_BIT As Integer = 256
-    ''' <summary>
-    ''' Byte arithmetic below also uses this constant as the plain number 65536.
-    ''' </summary>
-    Public Const TPS_CAL_BIT As Integer = 65536
 
     Public Function EcuUnitsToGramsPerRev(ByVal x As Short) As Single
         EcuUnitsToGramsPerRev = CSng(x / 100)

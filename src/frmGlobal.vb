@@ -524,6 +524,7 @@ Partial Module frmGlobal
     Public Const frmLambdaArrayWindowNumber As Integer = 27
     Public Const frm3dLambdaDesiredWindowNumber As Integer = 28
     Public Const frm3dLambdaCorrectionWindowNumber As Integer = 29
+    Public Const frmSccaWindowNumber As Integer = 30
     Public Const frmBrowserHelpFileWindowNumber As Integer = 31
     Public Const frmSensorWindowNUmber As Integer = 32
     Public Const frmDataUserWindowNumber As Integer = 33

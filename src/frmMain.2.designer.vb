@@ -51,4 +51,8 @@ Partial Class frmMain
     Friend WithEvents menuGetHelp As ToolStripMenuItem
     Friend WithEvents menuPinout As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents menuCanBus As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents menuFileCompare As ToolStripMenuItem
+    Friend WithEvents menuOnOff As ToolStripMenuItem
+    Friend WithEvents menuUserCut As ToolStripMenuItem
+    Friend WithEvents menuUserDigitalInputs As ToolStripMenuItem
 End Class

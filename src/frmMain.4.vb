@@ -179,15 +179,15 @@ End Sub
         ' Keeps the container just 4 pixels taller than its toolbar.
         ToolStripContainer1.Height = ToolStrip1.Height + 4
 
-        Me.Top = saveWindow(myWindow.MAIN_WINDOW).top
-        Me.Left = saveWindow(myWindow.MAIN_WINDOW).left
-        Me.Width = saveWindow(myWindow.MAIN_WINDOW).width
-        Me.Height = saveWindow(myWindow.MAIN_WINDOW).height
+        Me.Top = saveWindow(frmMainWindowNumber).top
+        Me.Left = saveWindow(frmMainWindowNumber).left
+        Me.Width = saveWindow(frmMainWindowNumber).width
+        Me.Height = saveWindow(frmMainWindowNumber).height
         ' A window saved as minimized is restored as Normal, so the program never starts hidden.
-        If (saveWindow(myWindow.MAIN_WINDOW).windowState = FormWindowState.Minimized) Then
+        If (saveWindow(frmMainWindowNumber).windowState = FormWindowState.Minimized) Then
             Me.WindowState = FormWindowState.Normal
         Else
-            Me.WindowState = saveWindow(myWindow.MAIN_WINDOW).windowState
+            Me.WindowState = saveWindow(frmMainWindowNumber).windowState
         End If
 
         Me.Text = mainWindowLabel
@@ -302,7 +302,7 @@ End Sub
 
     End Sub
 
-    Private Sub ecuNotesLabel_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ecuNotesLabel.Click
+    Private Sub ecuNotesLabel_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ecuNotesLabel.Click, menuEcuNotes.Click
         ' Notes open only after a valid password.
         If passwordValidFlag Then
             OpenNotes()
@@ -765,7 +765,7 @@ End Sub
         Me.Close()
     End Sub
 
-    Private Sub CloseAllToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub CloseAllToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuCloseAllWindows.Click
         'Closes all Child Forms
         Dim ChildForm As Form
         ' MdiChildren returns an array, so closing children inside the loop does not disturb the

@@ -19,7 +19,7 @@ Partial Public Class frmMain
         OpenDigitalInput()
     End Sub
 
-    Private Sub menuOnOff_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub menuOnOff_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuOnOff.Click
         openDigitalOutput()
     End Sub
 
@@ -685,6 +685,8 @@ Partial Public Class frmMain
         frmCylinderIgnition.BringToFront()
     End Sub
     Public Sub OpenLight()
+        frmLight.SetupWindow()
+        frmLight.BringToFront()
     End Sub
     Public Sub OpenAnalog1()
         frmAnalog1.SetupWindow()

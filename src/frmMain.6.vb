@@ -353,6 +353,9 @@ Partial Public Class frmMain
         frmPinout.MdiParent = Me
         frmPinout.Visible = False
 
+        frmLight.MdiParent = Me
+        frmLight.Visible = False
+
     End Sub
 
 

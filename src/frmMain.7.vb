@@ -316,7 +316,7 @@ Partial Public Class frmMain
             myMsgBox("ECU NOT Online!", myMsgBoxType.Critical, False)
         End If
     End Sub
-    Private Sub SaveButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SaveButton.Click
+    Private Sub SaveButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles SaveButton.Click, ToolStripButton1.Click
         SaveToEcu()
     End Sub
     Private Sub MenuSaveEcuData_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuSaveEcuData.Click
@@ -380,6 +380,9 @@ Partial Public Class frmMain
         frmRelay.Visible = False
         frmCanBus.Visible = False
         frmSystem.Visible = False
+        frmEthernetSetup.Visible = False
+        frmPinout.Visible = False
+        frmLight.Visible = False
 
         ' The slider is reset only while it is showing. All windows here are hidden, not closed,
         ' so their state stays for the next show.
@@ -604,23 +607,7 @@ Partial Public Class frmMain
 
         SetupLoadLabels()
 
-        ' MAP units follow systemPressureType: 0 gives Psi, any other value gives Kpa. An unknown
-        ' load type leaves the line blank.
-        Select Case engineData.loadType
-            Case LOAD_TYPE_TPS
-                loadString = "TPS Percent"
-            Case LOAD_TYPE_MAP
-
-                If (engineData.systemPressureType = 0) Then
-                    loadString = "MAP Psi"
-                Else
-                    loadString = "MAP Kpa"
-                End If
-            Case LOAD_TYPE_MAF
-                loadString = "MAF LOAD g/rev"
-            Case Else
-                ' unknown
-        End Select
+        loadString = csvLoadTypeString()
 
         ' Choose lambda or AFR to display
         If (engineData.lambdaDisplayType = 1) Then
@@ -660,6 +647,29 @@ Partial Public Class frmMain
             outputFile.Close()
         End Using
     End Sub
+    ''' <summary>
+    ''' MAP units follow systemPressureType: 0 gives Psi, any other value gives Kpa. An unknown
+    ''' load type gives a blank line.
+    ''' </summary>
+    Private Function csvLoadTypeString() As String
+        Dim loadString As String = ""
+        Select Case engineData.loadType
+            Case LOAD_TYPE_TPS
+                loadString = LOAD_TYPE_TPS_STRING
+            Case LOAD_TYPE_MAP
+
+                If (engineData.systemPressureType = 0) Then
+                    loadString = LOAD_TYPE_MAP_PSI_STRING
+                Else
+                    loadString = LOAD_TYPE_MAP_KPA_STRING
+                End If
+            Case LOAD_TYPE_MAF
+                loadString = LOAD_TYPE_MAF_STRING
+            Case Else
+                ' unknown
+        End Select
+        Return loadString
+    End Function
     Private Sub ExportFuelMenu_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Dim mySaveFileDialog As New SaveFileDialog
         Dim fileName As String

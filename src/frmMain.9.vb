@@ -56,7 +56,7 @@ Partial Public Class frmMain
         openUser(7)
     End Sub
 
-    Private Sub menuUserCut_Click(sender As Object, e As EventArgs)
+    Private Sub menuUserCut_Click(sender As Object, e As EventArgs) Handles menuUserCut.Click
         OpenAnalog1()
     End Sub
 
@@ -162,6 +162,7 @@ Partial Public Class frmMain
             Case 57
                 frm3dGraph.Visible = False
             Case 12
+                frmLight.Visible = False
             Case 46
                 frmCompArray(0).Visible = False
             Case 47
@@ -197,6 +198,12 @@ Partial Public Class frmMain
 
             Case 87
                 frmDigitalInputModify.Visible = False
+            Case 49
+                frmRelay.Visible = False
+            Case 58
+                frmEthernetSetup.Visible = False
+            Case 96
+                frmPinout.Visible = False
             Case 0
                 windowFoundFlag = False
             ' An unlisted code is written to debug output and saveWindow is left untouched.
@@ -220,7 +227,7 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub menuStatus1_Click(sender As Object, e As EventArgs) Handles menuStatus1.Click
-
+        OpenStatus1()
     End Sub
 
     Private Sub menuDisplay_Click(sender As Object, e As EventArgs) Handles menuDisplay0.Click
@@ -360,7 +367,7 @@ Partial Public Class frmMain
         reBootEcu()
     End Sub
 
-    Private Sub menuUserDigitalInputs_Click(sender As Object, e As EventArgs)
+    Private Sub menuUserDigitalInputs_Click(sender As Object, e As EventArgs) Handles menuUserDigitalInputs.Click
         OpenDigitalInputModify()
     End Sub
 
@@ -401,7 +408,7 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub menuFileCompare_Click(sender As Object, e As EventArgs)
+    Private Sub menuFileCompare_Click(sender As Object, e As EventArgs) Handles menuFileCompare.Click
         frmCompare.Visible = True
     End Sub
 

@@ -58,6 +58,10 @@ Partial Class frmMain
         Me.menuRelayOutputs = New System.Windows.Forms.ToolStripMenuItem()
         Me.ToolStripSeparator16 = New System.Windows.Forms.ToolStripSeparator()
         Me.MenuDigitalInputs = New System.Windows.Forms.ToolStripMenuItem()
+        Me.menuUserDigitalInputs = New System.Windows.Forms.ToolStripMenuItem()
+        Me.menuOnOff = New System.Windows.Forms.ToolStripMenuItem()
+        Me.menuUserCut = New System.Windows.Forms.ToolStripMenuItem()
+        Me.menuFileCompare = New System.Windows.Forms.ToolStripMenuItem()
         Me.menuLaunchControl = New System.Windows.Forms.ToolStripMenuItem()
         Me.menuSecondaryTables = New System.Windows.Forms.ToolStripMenuItem()
         Me.ToolStripSeparator23 = New System.Windows.Forms.ToolStripSeparator()
@@ -186,7 +190,7 @@ Partial Class frmMain
         '
         'FileMenu
         '
-        Me.FileMenu.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.OpenToolStripMenuItem, Me.OpenIgnitionMenu, Me.ToolStripSeparator3, Me.SaveToolStripMenuItem, Me.SaveAsToolStripMenuItem, Me.ToolStripSeparator6, Me.ExportMenuItem, Me.ImportMenuItem, Me.ToolStripSeparator4, Me.ExitToolStripMenuItem})
+        Me.FileMenu.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.OpenToolStripMenuItem, Me.OpenIgnitionMenu, Me.ToolStripSeparator3, Me.SaveToolStripMenuItem, Me.SaveAsToolStripMenuItem, Me.ToolStripSeparator6, Me.ExportMenuItem, Me.ImportMenuItem, Me.menuFileCompare, Me.ToolStripSeparator4, Me.ExitToolStripMenuItem})
         Me.FileMenu.ImageTransparentColor = System.Drawing.SystemColors.ActiveBorder
         Me.FileMenu.Name = "FileMenu"
         Me.FileMenu.Size = New System.Drawing.Size(37, 20)
@@ -228,6 +232,12 @@ Partial Class frmMain
         Me.SaveAsToolStripMenuItem.ShortcutKeys = CType((System.Windows.Forms.Keys.Control Or System.Windows.Forms.Keys.A), System.Windows.Forms.Keys)
         Me.SaveAsToolStripMenuItem.Size = New System.Drawing.Size(254, 22)
         Me.SaveAsToolStripMenuItem.Text = "Save Tuning File to PC &As"
+        '
+        'menuFileCompare
+        '
+        Me.menuFileCompare.Name = "menuFileCompare"
+        Me.menuFileCompare.Size = New System.Drawing.Size(254, 22)
+        Me.menuFileCompare.Text = "Tuning File Compare"
         '
         'ToolStripSeparator6
         '
@@ -410,7 +420,7 @@ Partial Class frmMain
         '
         'MenuTuning
         '
-        Me.MenuTuning.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.MenuIgnition, Me.ToolStripSeparator10, Me.menuIgnitionComp, Me.ToolStripSeparator12, Me.menuRelayOutputs, Me.ToolStripSeparator16, Me.MenuDigitalInputs, Me.menuLaunchControl, Me.menuSecondaryTables, Me.ToolStripSeparator23, Me.menuTuningSlider, Me.ToolStripSeparator27, Me.menuEcuNotes, Me.ToolStripSeparator14, Me.MenuSaveEcuData, Me.MenuPassword})
+        Me.MenuTuning.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.MenuIgnition, Me.ToolStripSeparator10, Me.menuIgnitionComp, Me.ToolStripSeparator12, Me.menuRelayOutputs, Me.menuOnOff, Me.ToolStripSeparator16, Me.MenuDigitalInputs, Me.menuUserDigitalInputs, Me.menuUserCut, Me.menuLaunchControl, Me.menuSecondaryTables, Me.ToolStripSeparator23, Me.menuTuningSlider, Me.ToolStripSeparator27, Me.menuEcuNotes, Me.ToolStripSeparator14, Me.MenuSaveEcuData, Me.MenuPassword})
         Me.MenuTuning.Name = "MenuTuning"
         Me.MenuTuning.Size = New System.Drawing.Size(56, 20)
         Me.MenuTuning.Text = "&Tuning"
@@ -498,6 +508,12 @@ Partial Class frmMain
         Me.menuRelayOutputs.Size = New System.Drawing.Size(218, 22)
         Me.menuRelayOutputs.Text = "Relay/Output Control"
         '
+        'menuOnOff
+        '
+        Me.menuOnOff.Name = "menuOnOff"
+        Me.menuOnOff.Size = New System.Drawing.Size(218, 22)
+        Me.menuOnOff.Text = "On/Off Output Control"
+        '
         'ToolStripSeparator16
         '
         Me.ToolStripSeparator16.Name = "ToolStripSeparator16"
@@ -508,6 +524,18 @@ Partial Class frmMain
         Me.MenuDigitalInputs.Name = "MenuDigitalInputs"
         Me.MenuDigitalInputs.Size = New System.Drawing.Size(218, 22)
         Me.MenuDigitalInputs.Text = "Switch Inputs"
+        '
+        'menuUserDigitalInputs
+        '
+        Me.menuUserDigitalInputs.Name = "menuUserDigitalInputs"
+        Me.menuUserDigitalInputs.Size = New System.Drawing.Size(218, 22)
+        Me.menuUserDigitalInputs.Text = "Switch Inputs Modify Ignition"
+        '
+        'menuUserCut
+        '
+        Me.menuUserCut.Name = "menuUserCut"
+        Me.menuUserCut.Size = New System.Drawing.Size(218, 22)
+        Me.menuUserCut.Text = "User Inputs Cut Ignition"
         '
         'menuLaunchControl
         '

@@ -257,6 +257,54 @@ Public Class frmOutput
         Next
     End Sub
 
+    ''' <summary>
+    ''' Loads the output type and its two thresholds in display units, the reverse of
+    ''' TextBoxLostFocus. updateFormFlag keeps the combo change from writing to the unit. Types
+    ''' with no threshold hide the boxes.
+    ''' </summary>
+    Public Sub UpdateForm()
+        Dim i As Integer
+        Dim value As Single
+        Dim unitText As String = ""
+        Dim showValues As Boolean = True
+        Dim outputType As Integer = frmGlobal.engineData.digitalOutputType(0)
+
+        updateFormFlag = True
+        myCombo.SelectedIndex = outputType
+        For i = 0 To UBound(TextBox1)
+            value = frmGlobal.engineData.digitalOutputValues(i)
+            Select Case outputType
+                Case frmGlobal.DIGITAL_OUTPUT_TYPE_MAP
+                    value = frmGlobal.EcuUnitsToPressure(frmGlobal.engineData.digitalOutputValues(i))
+                    unitText = frmGlobal.realTimeData.map.unit
+                Case frmGlobal.DIGITAL_OUTPUT_TYPE_TPS
+                    value = frmGlobal.EcuUnitsToPercent(frmGlobal.engineData.digitalOutputValues(i))
+                    unitText = " %"
+                Case frmGlobal.DIGITAL_OUTPUT_TYPE_ANALOG_1 To frmGlobal.DIGITAL_OUTPUT_TYPE_ANALOG_3, frmGlobal.DIGITAL_OUTPUT_TYPE_BATTERY_VOLTAGE
+                    value = frmGlobal.EcuUnitsToVolts(frmGlobal.engineData.digitalOutputValues(i))
+                    unitText = " V"
+                Case frmGlobal.DIGITAL_OUTPUT_TYPE_AIR, frmGlobal.DIGITAL_OUTPUT_TYPE_WATER
+                    value = frmGlobal.EcuUnitsToTemperature(frmGlobal.engineData.digitalOutputValues(i))
+                    unitText = frmGlobal.realTimeData.air.unit
+                Case frmGlobal.DIGITAL_OUTPUT_TYPE_RPM
+                    unitText = " rpm"
+                Case frmGlobal.DIGITAL_OUTPUT_TYPE_OFF, frmGlobal.DIGITAL_OUTPUT_TYPE_ALWAYS_ON, frmGlobal.DIGITAL_OUTPUT_TYPE_DIGITAL_INPUT_1, frmGlobal.DIGITAL_OUTPUT_TYPE_DIGITAL_INPUT_2
+                    showValues = False
+            End Select
+            TextBox1(i).myValue = value
+            TextBox1(i).Text = value.ToString(TextBox1(i).myFormat)
+            TextBox1(i).Visible = showValues
+            Label1(i).Visible = showValues
+        Next
+        Label1(0).Text = "On"
+        Label1(1).Text = "Off"
+        unitLabel.Text = unitText
+        unitLabel.Visible = showValues
+        unitLabel.Location = New Point(TextBox1(1).Right + 5, TextBox1(1).Top + 3)
+        infoLabel.Text = myCombo.Text
+        updateFormFlag = False
+    End Sub
+
     Private Sub TextBoxLostFocus(ByVal sender As Object, ByVal e As System.EventArgs)
 
         If (setupFlag = False) Then

@@ -87,7 +87,7 @@ Public Class frmOutputDiagnostics
         ' Add any initialization after the InitializeComponent() call.
 
         Me.Text = "Output Diagnostics"
-        windowNumber = eWindow.outputDiagnostics                                    ' the window number for this window
+        windowNumber = frmOutputDiagnosticsWindowNumber                                    ' the window number for this window
         myButtonColor = System.Drawing.SystemColors.Control                         ' the default button color
         DoubleBuffered = True                                                       ' prevent screen flicker
 
@@ -99,13 +99,13 @@ Public Class frmOutputDiagnostics
 
     Private Sub frmActivated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated
         '*************************************************************************************************
-        frmGlobal.windowWithFocus = eWindow.outputDiagnostics
+        frmGlobal.windowWithFocus = frmOutputDiagnosticsWindowNumber
     End Sub
     Private Sub frmDeactivate(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Deactivate
         '*************************************************************************************************
         ' Don't make these windows the last one with focus.
         '-------------------------------------------------------------------------------------------------
-        frmGlobal.windowWithFocus = eWindow.none
+        frmGlobal.windowWithFocus = 0
 
         ' Repeat mode runs only while this window is active; leaving it unchecks the box and stops
         ' the repeat.
@@ -260,13 +260,13 @@ Public Class frmOutputDiagnostics
         Select Case frmGlobal.engineData.relayType
 
 
-            Case eDigitalOutputType.none
+            Case RELAY_TYPE_NONE
                 dummy = "(Not Used)"
-            Case eDigitalOutputType.fuelPump
+            Case RELAY_TYPE_FUEL_PUMP
                 dummy = "(Fuel Pump)"
-            Case eDigitalOutputType.infoLight
+            Case RELAY_TYPE_INFO_LIGHT
                 dummy = "(Info Light)"
-            Case eDigitalOutputType.fan
+            Case RELAY_TYPE_FAN
                 dummy = "(Fan)"
             Case Else
                 dummy = "(unknown)"

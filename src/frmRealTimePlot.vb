@@ -108,7 +108,7 @@ Public Class frmRealTimePlot
         SetupFrame()
 
         Me.Text = "Real Time Plot"
-        windowNumber = formNumber.realTimePlot
+        windowNumber = frmRealTimePlotWindowNumber
         startFlag = False
 
         setupFinishedFlag = True
@@ -140,11 +140,11 @@ Public Class frmRealTimePlot
     End Sub
 
     Private Sub frmActivated(sender As Object, e As System.EventArgs) Handles Me.Activated
-        windowWithFocus = formNumber.realTimePlot
+        windowWithFocus = frmRealTimePlotWindowNumber
     End Sub
 
     Private Sub frmDeactivate(sender As Object, e As System.EventArgs) Handles Me.Deactivate
-        windowWithFocus = formNumber.none
+        windowWithFocus = 0
     End Sub
 
     Sub saveData()

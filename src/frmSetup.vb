@@ -1533,6 +1533,28 @@ Public Class frmSetup
     End Function
 
     ''' <summary>
+    ''' Loads the eight enable boxes from engineData under setupFlag, so no box writes to the unit.
+    ''' A user box is enabled only for a user slot that modifies ignition and has a channel.
+    ''' </summary>
+    Public Sub setupIgnitionEnables()
+        Dim tempFlag As Boolean = setupFlag
+        Dim index As Integer
+        setupFlag = True
+        With engineData
+            ignitionEnableCheckBox(IGNITION_ENABLE).Checked = EnableCheck(.ignitionEnable)
+            ignitionEnableCheckBox(IGNITION_ENABLE_AIR).Checked = EnableCheck(.ignitionCompAirEnable)
+            ignitionEnableCheckBox(IGNITION_ENABLE_WATER).Checked = EnableCheck(.ignitionCompWaterEnable)
+            ignitionEnableCheckBox(IGNITION_ENABLE_STARTING).Checked = EnableCheck(.ignitionCompStartingEnable)
+            ignitionEnableCheckBox(IGNITION_ENABLE_CYLINDER).Checked = EnableCheck(.cylinderCompIgnitionEnable)
+            For index = 0 To 2
+                ignitionEnableCheckBox(IGNITION_ENABLE_USER_1 + index).Checked = (.user(index).enable > 0)
+                ignitionEnableCheckBox(IGNITION_ENABLE_USER_1 + index).Enabled = (.user(index).type = USER_TYPE_MODIFY_IGNITION) And (.user(index).channel <> USER_CHANNEL_NONE)
+            Next
+        End With
+        setupFlag = tempFlag
+    End Sub
+
+    ''' <summary>
     ''' Only exactly 1 counts as enabled.
     ''' </summary>
     Private Function EnableCheck(ByVal value As Byte) As Boolean

@@ -47,7 +47,7 @@ Public Class frmSetupUserData
         Me.InitializeComponent()
 
         Me.Text = "Setup User Data"
-        Me.windowNumber = windowNumbers.setupUserData
+        Me.windowNumber = frmDataAcquisitionSetupWindowNumber
         ' True until SetupFrame has built the controls. The text, checkbox and sensor handlers
         ' check it, so building and loading the controls sends nothing to the unit.
         Me.setupFlag = True
@@ -55,7 +55,7 @@ Public Class frmSetupUserData
     End Sub
 
     Private Sub frmActivated(sender As Object, e As EventArgs) Handles Me.Activated
-        frmGlobal.windowWithFocus = windowNumbers.setupUserData
+        frmGlobal.windowWithFocus = frmDataAcquisitionSetupWindowNumber
     End Sub
 
     Private Sub frmDeactivate(sender As Object, e As EventArgs) Handles Me.Deactivate
@@ -148,10 +148,10 @@ Public Class frmSetupUserData
         'add help links
         With frmMain.myHelp
             For ii = 0 To UBound(analogFrame)
-                .SetHelpString(analogFrame(ii), frmGlobal.HelpTopics.analogInput)
+                .SetHelpString(analogFrame(ii), CStr(HELP_ID_SetupUserData))
             Next
             For ii = 0 To UBound(frequencyFrame)
-                .SetHelpString(frequencyFrame(ii), frmGlobal.HelpTopics.frequencyInput)
+                .SetHelpString(frequencyFrame(ii), CStr(HELP_ID_SetupUserData))
             Next
         End With
 

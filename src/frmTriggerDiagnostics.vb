@@ -1997,7 +1997,9 @@ Public Class frmTriggerDiagnostics
 
     End Sub
     Private Sub Grid_RowHeightChanged(ByVal sender As Object, ByVal e As System.Windows.Forms.DataGridViewRowEventArgs) Handles Grid.RowHeightChanged
-        If setupFinishedFlag Then reDrawGraph()
+        ' A hidden row's height does not show. Mono raises this event for every height hidePlots
+        ' sets below the minimum, so redrawing for hidden rows would never end.
+        If setupFinishedFlag And e.Row.Visible Then reDrawGraph()
     End Sub
 
     Private Sub Timer1_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles Timer1.Tick

@@ -43,6 +43,24 @@ Namespace My
 				Return defaultInstance
 			End Get
 		End Property
+		
+		<Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+		 Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+		 Global.System.Configuration.DefaultSettingValueAttribute("169.254.112.101")>  _
+		Public ReadOnly Property EcuDirectAddress() As String
+			Get
+				Return CType(Me("EcuDirectAddress"),String)
+			End Get
+		End Property
+		
+		<Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+		 Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+		 Global.System.Configuration.DefaultSettingValueAttribute("255.255.255.255")>  _
+		Public ReadOnly Property EcuBroadcastAddress() As String
+			Get
+				Return CType(Me("EcuBroadcastAddress"),String)
+			End Get
+		End Property
 	End Class
 End Namespace
 
