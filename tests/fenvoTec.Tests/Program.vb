@@ -1,0 +1,118 @@
+Imports System.Threading
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' The running program, started once for all tests through its own start path (My.Application runs
+''' frmMain), with the ECU stand-in of stubs/ answering on 127.0.0.2. Message boxes and other modal
+''' dialogs are answered by a timer on the program's own thread.
+''' </summary>
+Public Module Program
+    Public Const UnitAddress As String = "127.0.0.2"
+    ''' <summary>Every message box text, in the order shown.</summary>
+    Public ReadOnly Messages As New List(Of String)
+    ''' <summary>Buttons to press in the next message boxes; when empty a box gets its default.</summary>
+    Public ReadOnly Answers As New Queue(Of String)
+    ''' <summary>Called for any other visible modal dialog; it answers it.</summary>
+    Public OnDialog As Action(Of Form)
+    Public main As frmMain
+    Private standIn As Process
+    Private ReadOnly ready As New ManualResetEvent(False)
+    Private ReadOnly answered As New HashSet(Of Form)
+
+    Public Sub Start()
+        SyncLock Messages
+            If main IsNot Nothing Then Return
+            StartStandIn()
+            Global.fenvoTec.My.MySettings.Default("EcuDirectAddress") = UnitAddress
+            Global.fenvoTec.My.MySettings.Default("EcuBroadcastAddress") = UnitAddress
+            Dim t As New Thread(AddressOf RunProgram)
+            t.SetApartmentState(ApartmentState.STA)
+            t.IsBackground = True
+            t.Start()
+            If Not ready.WaitOne(120000) Then Throw New TimeoutException("the main window did not open")
+        End SyncLock
+    End Sub
+
+    Private Sub RunProgram()
+        Dim answerer As New Windows.Forms.Timer With {.Interval = 50}
+        AddHandler answerer.Tick, AddressOf AnswerDialogs
+        answerer.Start()
+        Global.fenvoTec.My.MyApplication.Main(New String() {})
+    End Sub
+
+    ''' <summary>Starts (or restarts) the ECU stand-in.</summary>
+    Public Sub StartStandIn()
+        StopStandIn()
+        Dim exe As String = IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory,
+                                                 "../../../../../stubs/EcuStandIn/bin/Debug/net48/EcuStandIn.exe"))
+        Dim info As New ProcessStartInfo("mono", """" & exe & """ " & UnitAddress) With {
+            .UseShellExecute = False, .RedirectStandardOutput = True}
+        Dim listening As New ManualResetEvent(False)
+        standIn = Process.Start(info)
+        AddHandler standIn.OutputDataReceived, Sub(s, a) listening.Set()
+        standIn.BeginOutputReadLine()
+        listening.WaitOne(20000)
+        AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() StopStandIn()
+    End Sub
+
+    Public Sub StopStandIn()
+        If standIn IsNot Nothing AndAlso Not standIn.HasExited Then standIn.Kill() : standIn.WaitForExit()
+        standIn = Nothing
+    End Sub
+
+    Private Sub AnswerDialogs(sender As Object, e As EventArgs)
+        If main Is Nothing Then
+            Dim f As frmMain = Global.fenvoTec.My.MyProject.Forms.frmMain
+            If Not answered.Contains(f) Then
+                answered.Add(f)
+                AddHandler f.Shown, Sub()
+                                        main = f
+                                        ready.Set()
+                                    End Sub
+            End If
+        End If
+        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+            If Not f.Visible OrElse Not f.Modal OrElse answered.Contains(f) Then Continue For
+            answered.Add(f)
+            If TypeOf f Is frmSplash Then
+                f.Close()
+            ElseIf TypeOf f Is frmMsg Then
+                Dim box As frmMsg = DirectCast(f, frmMsg)
+                Messages.Add(box.myMessageString)
+                Dim answer As String
+                If Answers.Count > 0 Then
+                    answer = Answers.Dequeue()
+                ElseIf box.myMessageType = myMsgBoxType.FindEcu Then
+                    answer = "Direct"
+                ElseIf box.myMessageType = myMsgBoxType.YesNo Or box.myMessageType = myMsgBoxType.YesNoCancel Then
+                    answer = "No"
+                Else
+                    answer = "OK"
+                End If
+                box.Controls.OfType(Of Button).First(Function(b) b.Text = answer).PerformClick()
+            ElseIf OnDialog IsNot Nothing Then
+                OnDialog(f)
+            End If
+        Next
+    End Sub
+
+    ''' <summary>Runs code on the program's thread.</summary>
+    Public Sub Ui(action As Action)
+        main.Invoke(action)
+    End Sub
+
+    Public Function Ui(Of T)(func As Func(Of T)) As T
+        Return DirectCast(main.Invoke(func), T)
+    End Function
+
+    ''' <summary>Waits until the condition, checked on the program's thread, holds.</summary>
+    Public Function WaitFor(condition As Func(Of Boolean), Optional seconds As Integer = 10) As Boolean
+        Dim limit As Date = Now.AddSeconds(seconds)
+        Do
+            If Ui(condition) Then Return True
+            Thread.Sleep(100)
+        Loop While Now < limit
+        Return False
+    End Function
+End Module
