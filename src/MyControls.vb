@@ -194,9 +194,12 @@ Public Class MyDataGridView
 
     Protected Overrides Function ProcessDialogKey(keyData As Keys) As Boolean
         If keyData = Keys.Escape Then _myEscKeyPressedFlag = True
-        ' The grid treats Ctrl+Enter as commit without moving to the next row, so Enter keeps the
-        ' current cell.
-        If keyData = Keys.Enter Then keyData = Keys.Return Or Keys.Control
+        ' Enter commits the edit and keeps the current cell (what the grid does for Ctrl+Enter,
+        ' which Mono's grid ignores).
+        If keyData = Keys.Enter Then
+            EndEdit()
+            Return True
+        End If
         Return MyBase.ProcessDialogKey(keyData)
     End Function
 

@@ -57,8 +57,14 @@ End Class
 Public Class MyToolStripButton
     Inherits ToolStripControlHost
 
+    ''' <summary>
+    ''' Raised when the button is clicked. Mono's host does not pass the button's Click on.
+    ''' </summary>
+    Public Shadows Event Click As EventHandler
+
     Public Sub New()
         MyBase.New(New Button)
+        AddHandler Control.Click, Sub(sender, e) RaiseEvent Click(Me, e)
     End Sub
 
 End Class

@@ -966,10 +966,10 @@ Public Class frmCompare
             .Columns(6).Width = 30
 
             ' Columns 1, 4 and 7 hold keyCountMax values. They are written by checkKeys but never
-            ' displayed.
-            .Columns(1).Width = 0
-            .Columns(4).Width = 0
-            .Columns(7).Width = 0
+            ' displayed. .NET raises a smaller width to MinimumWidth; Mono throws, so it is set here.
+            .Columns(1).Width = .Columns(1).MinimumWidth
+            .Columns(4).Width = .Columns(4).MinimumWidth
+            .Columns(7).Width = .Columns(7).MinimumWidth
 
             .Columns(1).Visible = False
             .Columns(4).Visible = False

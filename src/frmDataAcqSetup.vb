@@ -1350,7 +1350,8 @@ Public Class frmDataAcqSetup
 
         ' Files are listed newest first by last write time.
         For Each finfo As FileInfo In (From f As FileInfo In arrFiles Order By f.LastWriteTime).Reverse()
-            line = finfo.ToString
+            ' Name, not ToString: Mono's ToString gives the whole path.
+            line = finfo.Name
             lowerLine = line.ToLower()
 
 

@@ -645,6 +645,8 @@ Public Class frmDisplay
             Next
         Next
         menuInlcudeDigital.Checked = myDisplayIncludeDigital(myIndex)
+        ' A layout read from a file or a standard display changes the size, so the menu follows.
+        displaySizeCombo.SelectedIndex = myDisplaySize(myIndex)
 
         updateValues()
 

@@ -178,6 +178,9 @@ Module frmEthernet
                 ecuOnline = False
                 Call ecuNotFoundMessage()
         End Select
+        ' The live poll updates the status bar only while online, so a failed search shows
+        ' Offline here.
+        If Not ecuOnline Then Call frmMain.UpdateStatusBar()
         ' Replaces the broadcast or direct target with the unit's reported address, so all later
         ' requests are unicast to it.
         If ecuOnline Then
@@ -1544,6 +1547,7 @@ Module frmEthernet
         stop2 = UBound(arrayData.ignition.backgroundColor, 2)
 
         tmp = encodeColorIndex(arrayData.ignition.backgroundColor(0, 0), IGNITION_TYPE)
+        interlaceIndex = (stop2 \ 2 + 1) * (stop1 \ 2 + 1)
 
         ' Steps by 2 in both dimensions, one packed byte per block. On an odd-sized grid the last
         ' row or column leaves its missing partner bits at zero.
@@ -1563,8 +1567,8 @@ Module frmEthernet
                                                          1, interlaceCount + 1), IGNITION_TYPE) * 64)
 
                 End If
-                ' interlaceIndex starts at the Integer default of 0. Packed blocks are written
-                ' from the start of extraArray with the second dimension advancing fastest.
+                ' Packed blocks are written from the base decodeExtraArray reads them at, with
+                ' the second dimension advancing fastest.
                 engineData.extraArray(interlaceIndex) = tmp
                 interlaceIndex = interlaceIndex + 1
             Next
@@ -1611,7 +1615,7 @@ Module frmEthernet
         arrayBase = (stop2 \ 2 + 1) * (stop1 \ 2 + 1)
         For interlaceCount = 0 To stop2
             For j = 0 To stop1
-                interlaceindex = arrayBase + interlaceCount \ 2 + j \ 2 * (stop2 \ 2 + 1)
+                interlaceindex = arrayBase + interlaceCount \ 2 + (j \ 2) * (stop2 \ 2 + 1)
                 ' decodeColorIndex takes the second-dimension index as its row and j as its
                 ' column. This matches the bit placement in encodeExtraArray, where an odd j
                 ' shifts by 4 and an odd k by 16.
@@ -1685,8 +1689,8 @@ Module frmEthernet
         Dim result As Color
 
         ' Same as row Mod 2. Negative indices are not expected.
-        rowBit = CByte(row - (row \ 2 * 2))
-        colBit = CByte(col - (col \ 2 * 2))
+        rowBit = CByte(row - (row \ 2) * 2)
+        colBit = CByte(col - (col \ 2) * 2)
 
         If ((rowBit = 0) And
         (colBit = 0)) Then lookup = value And 3
@@ -2611,7 +2615,7 @@ Module frmEthernet
                     .cylinderCompIgnitionType = receiveBytes(index + 5)
 
 
-                    index = index + 5
+                    index = index + 6
                     '    end of the left over stuff
 
                     For i = 0 To 7
@@ -2622,13 +2626,13 @@ Module frmEthernet
 
                     For i = 0 To 7
                         For j = 0 To 7
-                            .cylinderCompIgnitionValueArray(j, i) = CShort(SignedIntConversion(receiveBytes(index),
+                            .cylinderCompIgnitionValueArray(i, j) = CShort(SignedIntConversion(receiveBytes(index),
                                                                           receiveBytes(index + 1)))
                             index = index + 2
                         Next
                     Next
-                    ' Skips 8 bytes after the 8x8 value grid before the digital output fields.
-                    index = index + 8
+                    ' Skips 7 bytes after the 8x8 value grid before the digital output fields.
+                    index = index + 7
 
                     .digitalOutputType(0) = receiveBytes(index)
                     .digitalOutputValues(0) = CShort(SignedIntConversion(receiveBytes(index + 1),
@@ -4357,9 +4361,9 @@ Module frmEthernet
     End Function
     '
     Public Function ReadUserArrays(ByVal index As Byte) As Boolean
-        ' Reads one user input entry from a 200-byte reply. Each entry holds a channel word and
-        ' then a type word. The result is True only when the reply length and index both pass, and
-        ' every other path returns the default False.
+        ' Reads one user input entry from a 200-byte reply. Each entry holds a type word and
+        ' then a channel word, as WriteUserArrays sends them. The result is True only when the
+        ' reply length and index both pass, and every other path returns the default False.
         Dim j As Integer
         Dim k As Integer
         Dim cycleCount As Integer
@@ -4398,10 +4402,10 @@ Module frmEthernet
                             cycleCount = 7
                             j = UBound(.channelArray)
                             For k = 0 To j
-                                .channelArray(k) = CShort(SignedIntConversion(receiveBytes(cycleCount),
-                                                                            receiveBytes(cycleCount + 1)))
-                                .typeArray(k) = CShort(SignedIntConversion(receiveBytes(cycleCount + 2),
+                                .channelArray(k) = CShort(SignedIntConversion(receiveBytes(cycleCount + 2),
                                                                             receiveBytes(cycleCount + 3)))
+                                .typeArray(k) = CShort(SignedIntConversion(receiveBytes(cycleCount),
+                                                                            receiveBytes(cycleCount + 1)))
 
 
                                 cycleCount = cycleCount + 4

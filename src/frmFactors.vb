@@ -562,9 +562,11 @@ Public Class frmFactors
                     mylabels2(i).Location = New Point(factorEnableRight, .dataY(i) - 5)
                     mylabels2(i).Visible = True
                 Else
-                    ' dataY 0 marks a hidden row.
+                    ' dataY 0 marks a hidden row. With nothing enabled, myLabels(0) stays shown for
+                    ' the message below: hiding and showing it on every paint would paint again
+                    ' without end (Mono paints at once when a control is shown).
                     .dataY(i) = 0
-                    myLabels(i).Visible = False
+                    myLabels(i).Visible = (count < 1 And i = 0)
                     myLabels1(i).Visible = False
                     mylabels2(i).Visible = False
                 End If

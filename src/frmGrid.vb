@@ -45,6 +45,14 @@ Public Class frmGrid
         forceCursorUpdateFlag = True
     End Sub
 
+    ''' <summary>
+    ''' Mono raises no Activated when the user clicks into a table window, so a click in the grid
+    ''' activates the window when it is not the one with focus yet.
+    ''' </summary>
+    Private Sub Grid_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Grid.MouseDown
+        If windowWithFocus <> WindowNumber Then frmGrid_Activated(sender, e)
+    End Sub
+
     Public Sub setupGridMenuStrip()
         ' The spaces line up the amounts in one column. SetupWindow gives these items a monospaced
         ' font.
@@ -1237,14 +1245,16 @@ Public Class frmGrid
                 End If
                 If startRow + i < dgv.RowCount Then
                     ' CSng throws on non-numeric text. The exception reaches menuItemPaste_Click,
-                    ' and cells pasted before it keep their new values.
-                    AdjustArray(CSng(sCells(j)), startCol + j, startRow + i)
+                    ' and cells pasted before it show their new values but reach neither the
+                    ' table nor the unit.
+                    dgv.Rows(startRow + i).Cells(startCol + j).Value = CSng(sCells(j))
                     dgv.Rows(startRow + i).Cells(startCol + j).Selected = True
                 End If
             Next
         Next
         ' Multiply by 1 and add 0 leaves the values as pasted. The call recomputes the box of the
-        ' newly selected pasted cells, writes that block to the unit, and redraws the plots.
+        ' newly selected pasted cells, saves the table for undo before the pasted values reach it,
+        ' puts them into the table, writes that block to the unit, and redraws the plots.
         Me.ModifyGrid(0.0F, 1.0F)
     End Sub
 

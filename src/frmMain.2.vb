@@ -134,6 +134,17 @@ Partial Public Class frmMain
     End Sub
 
     ''' <summary>
+    ''' Mono raises an MDI child's Activated only when the child is first shown; switching to a
+    ''' child brings at most the Deactivate of the one left. The Activated of the child now active
+    ''' is raised here, so it sets windowWithFocus as it does on Windows.
+    ''' </summary>
+    Private Sub frmMain_MdiChildActivate(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.MdiChildActivate
+        If ActiveMdiChild IsNot Nothing Then
+            GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(ActiveMdiChild, New Object() {EventArgs.Empty})
+        End If
+    End Sub
+
+    ''' <summary>
     ''' Reads an ignition table written by ExportDataToCsvFile: the title, the load type, the RPM
     ''' row, then one row per load with the values from the third field on. The table is changed
     ''' only when every value reads.

@@ -769,9 +769,10 @@ End Sub
         'Closes all Child Forms
         Dim ChildForm As Form
         ' MdiChildren returns an array, so closing children inside the loop does not disturb the
-        ' iteration.
+        ' iteration. Only the shown ones are closed: Close disposes a child that was never shown,
+        ' and the program keeps reusing every child.
         For Each ChildForm In Me.MdiChildren
-            ChildForm.Close()
+            If ChildForm.Visible Then ChildForm.Close()
         Next ChildForm
 
     End Sub

@@ -390,7 +390,7 @@ Partial Public Class frmMain
 
                 'Chr(26) = EOF marker for WinHEX, and other programs.
 
-                myString = "Contoso Ignition File (V" & CStr(6) & "." & CStr(0) & ") v" & versionString & "                           "
+                myString = "Performance Electronics File (V" & CStr(6) & "." & CStr(0) & ") v" & versionString & "                           "
 
                 ' The trailing spaces keep the title at least 50 characters long, and anything
                 ' longer is cut off at 50. With the writer's default UTF-8 encoding, those 50

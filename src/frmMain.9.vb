@@ -272,7 +272,12 @@ Partial Public Class frmMain
     Private Sub menuPrintClipBoard_Click(sender As Object, e As EventArgs) Handles menuPrintClipBoard.Click
         PrintDialog1.Document = PrintDocument1
         If (PrintDialog1.ShowDialog() = DialogResult.OK) Then
-            PrintDocument1.Print()
+            ' With no printer installed Print throws; that is reported in a message.
+            Try
+                PrintDocument1.Print()
+            Catch ex As Exception
+                myMsgBox("Can't print!" & vbNewLine & vbNewLine & ex.Message, myMsgBoxType.Ok, False)
+            End Try
         End If
     End Sub
 

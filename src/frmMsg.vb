@@ -70,11 +70,11 @@ Public Class frmMsg
         iconBox.Location = New Point(15, 15)
         Me.Controls.Add(iconBox)
 
-        messageLabel.AutoSize = True
-        messageLabel.MaximumSize = New Size(400, 0)
         messageLabel.Text = myMessageString
         messageLabel.Location = New Point(iconBox.Right + 15, 15)
         Me.Controls.Add(messageLabel)
+        ' Wrapped at 400 pixels; Mono's AutoSize would cut the last wrapped line.
+        messageLabel.Size = messageLabel.GetPreferredSize(New Size(400, 0))
 
         Dim buttonTop As Integer = Math.Max(iconBox.Bottom, messageLabel.Bottom) + 20
         Dim buttonLeft As Integer = 15

@@ -302,6 +302,8 @@ Public Class frmOutput
         unitLabel.Visible = showValues
         unitLabel.Location = New Point(TextBox1(1).Right + 5, TextBox1(1).Top + 3)
         infoLabel.Text = myCombo.Text
+        ' It sits where the On label is, so it shows only when the boxes are hidden.
+        infoLabel.Visible = Not showValues
         updateFormFlag = False
     End Sub
 

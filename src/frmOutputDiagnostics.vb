@@ -129,8 +129,9 @@ Public Class frmOutputDiagnostics
             Me.Visible = False                                                      ' and can't see it!
         End If
         ' This runs even when the close was cancelled, so hiding the window also clears the
-        ' disables and stops both timers.
-        ResetDisables()
+        ' disables and stops both timers. Mono also raises this event, when the main window
+        ' closes, for a window never shown, whose controls Load has not built yet.
+        If repeatCheckBox IsNot Nothing Then ResetDisables()
         ' fireDigital sets the wait cursor and only turnAllOff resets it. ResetDisables stops
         ' Timer1, so turnAllOff will not run, and the cursor is reset here instead.
         frmMain.Cursor = Cursors.Default

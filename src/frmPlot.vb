@@ -295,6 +295,10 @@ Public Class frmPlot
             unitLabel(index).Location = New Point(unitLabel(0).Left, myCheck(0).Top + labelPos)
             c1Label(index).Location = New Point(c1Label(0).Left, myCheck(0).Top + labelPos)
             c2Label(index).Location = New Point(c2Label(0).Left, myCheck(0).Top + labelPos)
+            ' The row covers infoLabel where they meet, as on Windows; Mono draws the later
+            ' infoLabel on top otherwise.
+            myCheck(index).BringToFront()
+            c1Label(index).BringToFront()
         End If
     End Sub
 

@@ -358,7 +358,8 @@ Public Class frmRealTimePlot
 
         For i = 0 To 3
             timeRange(i).Text = timeRange(i).Tag
-
+            ' Mono leaves an AutoSize radio button at a width that covers the next one.
+            timeRange(i).Size = timeRange(i).PreferredSize
         Next
         timeRange(1).Select()
 

@@ -123,7 +123,7 @@ Public Class frmSensor1
             Next index
         End If
 
-        If retVal Then Dispose()
+        If retVal Then Close()
 
     End Sub
 
@@ -131,13 +131,15 @@ Public Class frmSensor1
 
         ' Nothing has been changed in engineData at this point, because only Calibrate writes to
         ' it.
-        Dispose()
+        Close()
 
     End Sub
 
     Private Sub frmSensor1_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
-        setupFrame()
+        ' Closed rather than disposed, as Mono ends ShowDialog only on a close; shown again, the
+        ' form keeps its controls and reloads the values.
+        If infoText Is Nothing Then setupFrame() Else loadData()
 
         ' Any other index keeps the designer title "Calibrate Thermistor".
         Select Case thermistorCalIndex

@@ -55,7 +55,8 @@ Public Class frmSlider
     Private Sub frmFormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
 
         ' Closing always clears the live compensation, so the offset does not outlast the window.
-        resetData()
+        ' Mono also raises this for a child never shown (no trackbar yet) when the main window closes.
+        If Not setupFlag Then resetData()
 
         ' A close caused by anything other than the user leaves the window marked open.
         If e.CloseReason = CloseReason.UserClosing Then saveWindow(windowNumber).open = False

@@ -89,7 +89,9 @@ Public Sub SetupWindow()
     Private Sub SetupFrame()
 
         ' This Graphics is used only to measure text and is disposed after the columns are sized.
-        Dim graphic As Graphics = Me.CreateGraphics
+        ' It is not the form's own: that would create the hidden window, which Mono then shows
+        ' whenever another MDI child is hidden.
+        Dim graphic As Graphics = Graphics.FromImage(New Bitmap(1, 1))
         Dim tmpsize As SizeF
         'Insert colors here as changing this will reset
         errorBackColor = Color.Yellow

@@ -123,7 +123,8 @@ Public Class frmStatus1
         '
         ' DESCRIPTION: Creating the screen
         '
-        formGraphics = CreateGraphics()
+        ' Not the form's own Graphics, which would create the hidden window (see frmStatus).
+        formGraphics = Graphics.FromImage(New Bitmap(1, 1))
         ' Setup Color
         errorBackColor = Color.Yellow
         errorForeColor = Color.Black

@@ -147,7 +147,8 @@ Public Class frmSystemColors
     Private Sub updateColors()
         loadData()
         frmEthernet.decodeExtraArray()
-        If frmMain.frmIgnitionGrid.Visible Then frmMain.frmIgnitionGrid.LoadData()
+        ' SetupWindow, not LoadData: the grid takes its tracer colour only there.
+        If frmMain.frmIgnitionGrid.Visible Then frmMain.frmIgnitionGrid.SetupWindow()
         For i = 0 To UBound(frmMain.frmCompArray)
             If frmMain.frmCompArray(i).Visible Then
                 frmMain.frmCompArray(i).setupColors()

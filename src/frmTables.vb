@@ -83,7 +83,9 @@ Public Class frmTables
         'If frmGlobal.OverrideDisposeFlag is set, then the Exit was from either frmMain closing
         'Or from a Shutdown. In this case, frmMain has set the OverrideDispose = True
         'Make sure the window disappears quickly...
-        If frmGlobal.overrideDisposeFlag = True Then
+        ' Shown modally, the close must go through: Mono ends ShowDialog only on a real close, not
+        ' when the dialog is merely hidden.
+        If frmGlobal.overrideDisposeFlag = True And Not Me.Modal Then
             e.Cancel = True
             'The window isn't disposed if we reach here so really there shouldn't be any need to be clean shutdown of threads
             'But just a backup, they should terminate when polling stops.
@@ -605,7 +607,7 @@ Public Class frmTables
         If Not Grid(index).myEscKeyPressedFlag Then
             Select Case index
                 Case 0
-                    default_value = frmGlobal.PercentToEcuUnits(loadArrayNew(e.ColumnIndex))
+                    default_value = frmGlobal.EcuUnitsToPercent(loadArrayNew(e.ColumnIndex))
                 Case 1
                     default_value = rpmArrayNew(e.ColumnIndex)
             End Select

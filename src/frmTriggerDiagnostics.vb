@@ -74,7 +74,7 @@ Public Class frmTriggerDiagnostics
     Dim myNumberOfInjectors As Byte                     'old number of injectors
     Dim myNumberOfCoils As Byte                         'old number of coils
     Dim mySyncSensorType As Byte
-    Dim infoText As String                          ' used to display trigger name, wheel type etc
+    Dim infoText As String = ""                     ' used to display trigger name, wheel type etc; empty before the first capture
     Dim waitForDelayFlag As Boolean
     Dim myLabelStrA As String
     Dim myLabelStrB As String

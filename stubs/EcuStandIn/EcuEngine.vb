@@ -37,6 +37,10 @@ Module EcuEngine
 
         Dim other() As Byte = cfg("other")
         Axis(other, 299, 26, If(other(8) = 1, e.map, e.tps), e.l1, e.l2)   ' loadType 1 = MAP, else TPS
+        ' Table rows run from the highest load down, the first lookup row above the second
+        ' (SetupLoadLabels, frmGrid.updateCursorDot).
+        Dim lower As Integer = e.l1
+        e.l1 = 25 - e.l2 : e.l2 = 25 - lower
         Axis(other, 351, 25, e.rpm, e.r1, e.r2)
         e.ign = (cfg("ign")(4 + e.l1 * 25 + e.r1) - 40) * 5        ' cell (raw-40)/2 deg, in tenths
         Return e
@@ -71,7 +75,7 @@ Module EcuEngine
         r(29) = CByte(If(logging, 3, 2))                           ' data logging: 2 idle, 3 logging
         r(48) = &H3                                                ' systemStatus1: running, co-processor ok
         r(49) = CByte(e.l1) : r(50) = CByte(e.l2) : r(51) = CByte(e.r1) : r(52) = CByte(e.r2)
-        r(53) = &H1                                                ' p2SystemStatus: configuration valid
+        r(53) = &H5                                                ' p2SystemStatus: configuration and state valid
         r(57) = 1                                                  ' digital outputs enabled
         PutU(r, 60, e.tps * 5)                                     ' TPS volts in mV
         PutU(r, 64, Counts(e.map * 1023 / 1500))
@@ -81,13 +85,13 @@ Module EcuEngine
         PutU(r, 72, Counts(e.batt * 1023 / 2200))
         PutU(r, 94, Counts((35 + 49.89) / 0.1501))                 ' board temperature 35 C
         r(121) = 1                                                 ' storage device
-        timeCounter = (timeCounter + 1) And &HFFFF
+        timeCounter = CInt(Math.Floor(Clock() * 800)) And &HFFFF   ' 800 Hz timer (frmRealTimePlot divides by 800)
         PutU(r, 126, timeCounter)
         r(173) = CByte(NumberOfCoils())
         PutU(r, 174, 300)                                          ' charge time 3.00 ms
         r(177) = CByte(wrapFlag)
         r(178) = CByte(lastRun)
-        PutU(r, 228, e.ign)
+        PutU(r, 228, (e.ign \ 5 + 40) * 100)                       ' base angle, ECU units x 100 (frmFactors)
         PutU(r, 345, e.rpm - lastRpm)
         lastRpm = e.rpm
         PutU(r, 506, curPage \ 16)

@@ -26,9 +26,8 @@ Module EcuState
     Private ReadOnly DigitalMap() As Integer = {0, 85, 2, 30, 294, 5, 10, 401, 4, 2, 442, 1, 3, 504, 4}
     Private ReadOnly AnalogMap() As Integer = {0, 456, 24}
     Private ReadOnly TableMap() As Integer = {0, 299, 102}
-    ' ReadOther reads the cylinder input words from 142, the same byte as the type (E:2640-2646).
-    ' The type is copied last so it stays a valid 0-2 and the high byte of input(0) reads as it.
-    Private ReadOnly CylinderMap() As Integer = {2, 142, 144, 0, 480, 1, 1, 142, 1}
+    ' ReadOther reads the cylinder type at 142, then the input and value words from 143 (E:2611-2628).
+    Private ReadOnly CylinderMap() As Integer = {2, 143, 144, 0, 480, 1, 1, 142, 1}
     Private ReadOnly ExtraWordsMap() As Integer = {0, 102, 32}
 
     Public Function Img(name As String) As Byte()
@@ -87,8 +86,7 @@ Module EcuState
             Case 44 : MapInto(p, other, ExtraWordsMap)
             Case 43 ' '+' comp A: [0] idx, reply[4+m] = payload[1+m] (E:4100 / E:3963)
                 Array.Copy(p, 1, cfg("compA" & (p(0) And 3)), 4, 89)
-            Case 81 ' 'Q' user arrays: [0] idx; kept in write order, so the program reads each
-                ' written type word as a channel word and the reverse (E:4303 / E:4359)
+            Case 81 ' 'Q' user arrays: [0] idx; kept in write order (E:4303 / E:4359)
                 If p(0) <= 2 Then Array.Copy(p, 1, cfg("user" & p(0)), 4, 79)
             Case 38 ' '&' user data: the write's gap byte at 128 has no place in the read (E:2951 / E:2852)
                 Array.Copy(p, 0, cfg("userData"), 6, 128)
@@ -106,8 +104,8 @@ Module EcuState
 
     ''' <summary>
     ''' Factory state: the blocks the program itself would write from its InitData defaults
-    ''' (src/frmGlobal.3.vb), pushed through ApplyWrite, plus an extra array of all 0xFF (no
-    ''' password, blank info string).
+    ''' (src/frmGlobal.3.vb), pushed through ApplyWrite, plus an extra array of 0xFF (no
+    ''' password, blank info string) but for the marker colours.
     ''' </summary>
     Public Sub ResetDefaults()
         cfg = New Dictionary(Of String, Byte())
@@ -127,8 +125,10 @@ Module EcuState
         For i As Integer = 0 To 2
             cfg("user" & i) = New Byte(199) {}
         Next
+        ' The marker colours (extra 182-363) stay 0, marker #1 in every cell, as the program
+        ' encodes its InitData colours (encodeExtraArray E:1533).
         For i As Integer = 4 To 655
-            cfg("extra")(i) = &HFF
+            If i < 4 + 182 Or i > 4 + 363 Then cfg("extra")(i) = &HFF
         Next
 
         Dim p(1023) As Byte

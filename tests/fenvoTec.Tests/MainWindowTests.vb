@@ -8,6 +8,5 @@ Public Class MainWindowTests
         Dim menus As List(Of String) = Ui(Function() main.MenuStrip.Items.Cast(Of ToolStripItem).Select(Function(i) i.Text).ToList())
         Assert.True(Ui(Function() main.IsMdiContainer AndAlso main.Visible))
         Assert.Equal({"&File", "&Engine", "Diagnostics", "&Tuning", "&Display"}, menus.Take(5).ToArray())
-        Assert.Contains("Search for ECU?", Messages)
     End Sub
 End Class

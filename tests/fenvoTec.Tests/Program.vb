@@ -31,6 +31,10 @@ Public Module Program
             t.IsBackground = True
             t.Start()
             If Not ready.WaitOne(120000) Then Throw New TimeoutException("the main window did not open")
+            ' Mono raises Shown while Load's start-up boxes are still open.
+            If Not WaitFor(Function() frmGlobal.ecuOnline AndAlso Not Application.OpenForms.Cast(Of Form).Any(Function(f) f.Modal AndAlso f.Visible), 60) Then
+                Throw New TimeoutException("the program did not go online")
+            End If
         End SyncLock
     End Sub
 
@@ -38,12 +42,25 @@ Public Module Program
         Dim answerer As New Windows.Forms.Timer With {.Interval = 50}
         AddHandler answerer.Tick, AddressOf AnswerDialogs
         answerer.Start()
+        ' An exception on the program's thread is written out instead of ending the thread, so one
+        ' fault does not take every later test with it.
+        AddHandler Application.ThreadException, Sub(s, a) Console.Error.WriteLine("program exception: " & a.Exception.ToString)
         Global.fenvoTec.My.MyApplication.Main(New String() {})
     End Sub
 
     ''' <summary>Starts (or restarts) the ECU stand-in.</summary>
     Public Sub StartStandIn()
         StopStandIn()
+        ' A stand-in left by an earlier run (the test host may end without its exit handlers) is
+        ' stopped first, so only this run's answers.
+        Dim pidFile As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "EcuStandIn.pid")
+        If IO.File.Exists(pidFile) Then
+            Try
+                Dim stale As Process = Process.GetProcessById(CInt(IO.File.ReadAllText(pidFile)))
+                If stale.ProcessName.StartsWith("mono") Then stale.Kill()
+            Catch
+            End Try
+        End If
         Dim exe As String = IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory,
                                                  "../../../../../stubs/EcuStandIn/bin/Debug/net48/EcuStandIn.exe"))
         Dim info As New ProcessStartInfo("mono", """" & exe & """ " & UnitAddress) With {
@@ -52,6 +69,7 @@ Public Module Program
         standIn = Process.Start(info)
         AddHandler standIn.OutputDataReceived, Sub(s, a) listening.Set()
         standIn.BeginOutputReadLine()
+        IO.File.WriteAllText(pidFile, CStr(standIn.Id))
         listening.WaitOne(20000)
         AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() StopStandIn()
     End Sub
@@ -73,15 +91,21 @@ Public Module Program
             End If
         End If
         For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-            If Not f.Visible OrElse Not f.Modal OrElse answered.Contains(f) Then Continue For
+            ' A dialog under a newer one is disabled and ignores clicks; it is answered once on top again.
+            If Not f.Visible OrElse Not f.Modal OrElse Not f.Enabled OrElse answered.Contains(f) Then Continue For
+            ' A message box gets its buttons in Load; it is answered once they are there.
+            If TypeOf f Is frmMsg AndAlso Not f.Controls.OfType(Of Button).Any() Then Continue For
             answered.Add(f)
+            ' A dialog kept by its form (e.g. a designer OpenFileDialog) is answered again when reshown.
+            AddHandler f.VisibleChanged, Sub(s, a) If Not DirectCast(s, Form).Visible Then answered.Remove(DirectCast(s, Form))
             If TypeOf f Is frmSplash Then
                 f.Close()
             ElseIf TypeOf f Is frmMsg Then
                 Dim box As frmMsg = DirectCast(f, frmMsg)
                 Messages.Add(box.myMessageString)
                 Dim answer As String
-                If Answers.Count > 0 Then
+                ' An answer this box has no button for waits for the next box (a test then fails cleanly).
+                If Answers.Count > 0 AndAlso box.Controls.OfType(Of Button).Any(Function(b) b.Text = Answers.Peek()) Then
                     answer = Answers.Dequeue()
                 ElseIf box.myMessageType = myMsgBoxType.FindEcu Then
                     answer = "Direct"
