@@ -44,10 +44,9 @@ Partial Module frmGlobal
             ReDim .ignition.raw(.rpmPoints, .loadPoints)
             ReDim .ignition.cal(.rpmPoints, .loadPoints)
 
-            ' This array has one more column than the other ignition arrays. The loop below
-            ' colours only columns 0..loadPoints, so the last column keeps the default Color
-            ' value.
-            ReDim .ignition.backgroundColor(.rpmPoints, .loadPoints + 1)
+            ' The same size as the other ignition arrays, so its 2x2 blocks pack into the
+            ' 169 marker bytes at extraArray 169..337 that the grid writes to the unit.
+            ReDim .ignition.backgroundColor(.rpmPoints, .loadPoints)
             ReDim .rpmArray(.rpmPoints)
             ReDim .rpmLabels(.rpmPoints)
             ReDim .loadArray(.loadPoints)

@@ -125,10 +125,10 @@ Module EcuState
         For i As Integer = 0 To 2
             cfg("user" & i) = New Byte(199) {}
         Next
-        ' The marker colours (extra 182-363) stay 0, marker #1 in every cell, as the program
+        ' The marker colours (extra 169-337) stay 0, marker #1 in every cell, as the program
         ' encodes its InitData colours (encodeExtraArray E:1533).
         For i As Integer = 4 To 655
-            If i < 4 + 182 Or i > 4 + 363 Then cfg("extra")(i) = &HFF
+            If i < 4 + 169 Or i > 4 + 337 Then cfg("extra")(i) = &HFF
         Next
 
         Dim p(1023) As Byte

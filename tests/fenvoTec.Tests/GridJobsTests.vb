@@ -215,20 +215,20 @@ Public Class GridJobsTests
     <Fact>
     Public Sub MarkerColoursAreKeptOnTheUnitAndShownAgainAfterFindEcu()
         Dim g As frmGrid = OpenGrid()
-        Dim before As Color = Ui(Function() arrayData.ignition.backgroundColor(20, 21))
+        Dim before As Color = Ui(Function() arrayData.ignition.backgroundColor(24, 25))
         Dim marker As Color = Ui(Function() main.MarkerButton2.BackColor)
         Try
             Ui(Sub()
-                   SelectCells(g, 20, 21, 21, 22)
+                   SelectCells(g, 23, 24, 24, 25)
                    main.MarkerButton2.PerformClick()
                End Sub)
             QuickFind()
-            Assert.Equal(marker, Ui(Function() arrayData.ignition.backgroundColor(20, 21)))
-            Assert.Equal(marker, Ui(Function() g.Grid(21, 22).Style.BackColor))
+            Assert.Equal(marker, Ui(Function() arrayData.ignition.backgroundColor(24, 25)))
+            Assert.Equal(marker, Ui(Function() g.Grid(24, 25).Style.BackColor))
         Finally
             Ui(Sub()
                    g.Activate()
-                   SelectCells(g, 20, 21, 21, 22)
+                   SelectCells(g, 23, 24, 24, 25)
                    main.ToolStrip1.Items.OfType(Of ToolStripButton).First(Function(b) b.BackColor = before).PerformClick()
                End Sub)
         End Try
