@@ -12,12 +12,6 @@ Public Class CompJobsTests
         If Not Ui(Function() ecuOnline) Then QuickFind()
     End Sub
 
-    Private Shared ReadOnly Property Forms As Global.fenvoTec.My.MyProject.MyForms
-        Get
-            Return Global.fenvoTec.My.MyProject.Forms
-        End Get
-    End Property
-
     ''' <summary>A private control field of a window.</summary>
     Private Shared Function Field(Of T)(f As Object, name As String) As T
         Const flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
@@ -25,11 +19,6 @@ Public Class CompJobsTests
         If fi Is Nothing Then Return DirectCast(f.GetType().GetProperty(name, flags).GetValue(f), T) ' WithEvents
         Return DirectCast(fi.GetValue(f), T)
     End Function
-
-    ''' <summary>Calls a protected method of the control, as the keyboard or focus change would.</summary>
-    Private Shared Sub CallProtected(c As Control, method As String, arg As Object)
-        GetType(Control).GetMethod(method, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(c, {arg})
-    End Sub
 
     ''' <summary>Clicks a grid cell, types the text and presses the key (Enter or Escape).</summary>
     Private Shared Sub TypeCell(g As DataGridView, col As Integer, row As Integer, text As String, Optional key As Keys = Keys.Enter)
@@ -39,12 +28,6 @@ Public Class CompJobsTests
         g.BeginEdit(True)
         g.EditingControl.Text = text
         CallProtected(g, "ProcessDialogKey", key)
-    End Sub
-
-    ''' <summary>Types into a text box and leaves it.</summary>
-    Private Shared Sub TypeBox(b As TextBox, text As String)
-        b.Text = text
-        CallProtected(b, "OnLostFocus", EventArgs.Empty)
     End Sub
 
     ''' <summary>
@@ -59,12 +42,6 @@ Public Class CompJobsTests
         Ui(clobber)
         QuickFind()
         Ui(Sub() menu.PerformClick())
-    End Sub
-
-    ''' <summary>Engine > Quick Find ECU; the "ECU Found!" box gets its OK.</summary>
-    Private Shared Sub QuickFind()
-        Ui(Sub() main.menuFindEcuQuick.PerformClick())
-        Assert.True(Ui(Function() ecuOnline))
     End Sub
 
     <Fact>
@@ -201,9 +178,9 @@ Public Class CompJobsTests
                 Sub()
                     Field(Of CheckBox)(f, "ignEnable").Checked = True
                     Dim boxes() As MyTextBox = Field(Of MyTextBox())(f, "ignText")
-                    TypeBox(boxes(0), "500")
-                    TypeBox(boxes(1), "12.5")
-                    TypeBox(boxes(2), "8")
+                    TypeInto(boxes(0), "500")
+                    TypeInto(boxes(1), "12.5")
+                    TypeInto(boxes(2), "8")
                 End Sub,
                 Sub()
                     engineData.ignitionCompStartingEnable = 0
@@ -277,8 +254,8 @@ Public Class CompJobsTests
                 Sub()
                     Field(Of MyComboBox)(f, "typeCombo").SelectedIndex = RELAY_TYPE_RPM
                     Dim boxes() As MyTextBox = Field(Of MyTextBox())(f, "valueText")
-                    TypeBox(boxes(2), "6500")
-                    TypeBox(boxes(3), "6000")
+                    TypeInto(boxes(2), "6500")
+                    TypeInto(boxes(3), "6000")
                 End Sub,
                 Sub()
                     engineData.relayType = 0 : engineData.rpmOnValue = 0 : engineData.rpmOffValue = 0
@@ -329,7 +306,7 @@ Public Class CompJobsTests
                     Sub()
                         Field(Of MyComboBox())(f, "Combo")(0).SelectedIndex = DIGITAL_INPUT_TYPE_FIXED_ADVANCE
                         Field(Of CheckBox())(f, "directionCheck")(1).Checked = True
-                        TypeBox(Field(Of MyTextBox())(f, "fixedAdvanceText")(0), "12.5")
+                        TypeInto(Field(Of MyTextBox())(f, "fixedAdvanceText")(0), "12.5")
                     End Sub,
                     Sub()
                         engineData.digitalInputType(0) = 0 : engineData.digitalInputDirection = 0
@@ -351,8 +328,8 @@ Public Class CompJobsTests
                     Sub()
                         Field(Of MyComboBox)(f, "myCombo").SelectedIndex = DIGITAL_OUTPUT_TYPE_RPM
                         Dim boxes() As MyTextBox = Field(Of MyTextBox())(f, "TextBox1")
-                        TypeBox(boxes(0), "3000")
-                        TypeBox(boxes(1), "2500")
+                        TypeInto(boxes(0), "3000")
+                        TypeInto(boxes(1), "2500")
                     End Sub,
                     Sub()
                         engineData.digitalOutputType(0) = 0 : engineData.digitalOutputValues(0) = 0 : engineData.digitalOutputValues(1) = 0
@@ -376,8 +353,8 @@ Public Class CompJobsTests
                 Sub()
                     Field(Of MyComboBox())(f, "myChannelCombo")(0).SelectedIndex = 5
                     Dim boxes(,) As MyTextBox = Field(Of MyTextBox(,))(f, "myText")
-                    TypeBox(boxes(0, 0), "1.5")
-                    TypeBox(boxes(0, 1), "3.5")
+                    TypeInto(boxes(0, 0), "1.5")
+                    TypeInto(boxes(0, 1), "3.5")
                 End Sub,
                 Sub()
                     engineData.analogCutType(0) = 0 : engineData.analogCutChannel(0) = 0
@@ -412,7 +389,7 @@ Public Class CompJobsTests
                     Field(Of CheckBox)(f, "ignEnable").Checked = True
                     Field(Of CheckBox())(f, "ignInvertCheckBox")(0).Checked = True
                     Field(Of MyComboBox)(f, "ignFilter").SelectedIndex = 2
-                    TypeBox(Field(Of MyTextBox())(f, "ignText")(1), "-3.5")
+                    TypeInto(Field(Of MyTextBox())(f, "ignText")(1), "-3.5")
                 End Sub,
                 Sub()
                     engineData.digitalInputIgnCompEnable = 0 : engineData.digitalInputIgnCompFilter = 0
@@ -461,8 +438,8 @@ Public Class CompJobsTests
             EditAndReadBack(main.menuExtra, f,
                 Sub()
                     Dim boxes() As MyTextBox = Field(Of MyTextBox())(f, "setText")
-                    TypeBox(boxes(0), "1234")
-                    TypeBox(boxes(8), "-567")
+                    TypeInto(boxes(0), "1234")
+                    TypeInto(boxes(8), "-567")
                 End Sub,
                 Sub()
                     engineData.UIextraS(0) = 0 : engineData.SIextraS(0) = 0

@@ -6,13 +6,12 @@
 Public Class DiagJobsTests
     Implements IDisposable
 
-    Private ReadOnly temp As String = IO.Path.Combine(IO.Path.GetTempPath(), "diagjobs-" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly temp As String = TempFolder("diagjobs-" & Guid.NewGuid().ToString("N"))
     ''' <summary>What the next file dialog gets typed into it; Nothing presses Cancel.</summary>
     Private fileAnswer As String
 
     Public Sub New()
         Program.Start()
-        IO.Directory.CreateDirectory(temp)
         Messages.Clear()
     End Sub
 
@@ -22,23 +21,12 @@ Public Class DiagJobsTests
         IO.Directory.Delete(temp, True)
     End Sub
 
-    Private Shared ReadOnly Property Forms As Global.fenvoTec.My.MyProject.MyForms
-        Get
-            Return Global.fenvoTec.My.MyProject.Forms
-        End Get
-    End Property
-
     ''' <summary>Clicks an item that only the -s / -x switches (or nothing) show, with it shown.</summary>
     Private Shared Sub ClickShown(item As ToolStripItem)
         Dim shown As Boolean = item.Available
         item.Available = True
         item.PerformClick()
         item.Available = shown
-    End Sub
-
-    Private Shared Sub QuickFind()
-        Ui(Sub() main.menuFindEcuQuick.PerformClick())
-        Assert.True(Ui(Function() ecuOnline))
     End Sub
 
     ''' <summary>Types fileAnswer into a file dialog and presses Save/Open, or presses Cancel.</summary>

@@ -5,30 +5,6 @@
 Public Class EngineJobsTests
     Public Sub New()
         Program.Start()
-        ' The main window shows before its start-up search has ended.
-        Assert.True(WaitFor(Function() ecuOnline AndAlso Not Application.OpenForms.Cast(Of Form).Any(Function(f) f.Modal), 60))
-    End Sub
-
-    Private Shared ReadOnly Property Forms As Global.fenvoTec.My.MyProject.MyForms
-        Get
-            Return Global.fenvoTec.My.MyProject.Forms
-        End Get
-    End Property
-
-    ''' <summary>Every control of type T under root, in creation order.</summary>
-    Private Shared Function All(Of T As Control)(root As Control) As List(Of T)
-        Dim found As New List(Of T)
-        For Each c As Control In root.Controls
-            If TypeOf c Is T Then found.Add(DirectCast(c, T))
-            found.AddRange(All(Of T)(c))
-        Next
-        Return found
-    End Function
-
-    ''' <summary>The user types text into a box and leaves it.</summary>
-    Private Shared Sub TypeInto(box As TextBox, text As String)
-        box.Text = text
-        GetType(Control).GetMethod("OnLostFocus", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(box, {EventArgs.Empty})
     End Sub
 
     ''' <summary>The user selects the cells (column, row), types text into the first and ends the edit.</summary>
@@ -58,12 +34,6 @@ Public Class EngineJobsTests
     ''' <summary>Waits until the click that opened the dialog has returned.</summary>
     Private Shared Sub WaitDialogClosed()
         Assert.True(WaitFor(Function() dialogDone))
-    End Sub
-
-    ''' <summary>Engine > Quick Find ECU: reads everything back from the unit and restores the windows.</summary>
-    Private Shared Sub QuickFind()
-        Ui(Sub() main.menuFindEcuQuick.PerformClick())
-        Assert.True(Ui(Function() ecuOnline))
     End Sub
 
     <Fact>
@@ -275,7 +245,7 @@ Public Class EngineJobsTests
                    For col = 0 To 4
                        table(col, 1).Selected = True
                    Next
-                   GetType(Control).GetMethod("OnGotFocus", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(table, {EventArgs.Empty})
+                   CallProtected(table, "OnGotFocus", EventArgs.Empty)
                    f.menuInterpR.PerformClick()
                    EditCells(rpm, "1500", New Point(1, 0))
                    ' Auto fill the volt axis from Max 15 down to Min 9.

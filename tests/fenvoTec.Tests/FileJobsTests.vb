@@ -5,35 +5,10 @@ Imports System.IO
 ''' dialogs are answered as a user would: a path typed into the file-name box, then Open or Save.
 ''' </summary>
 Public Class FileJobsTests
-    Private Shared ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "file-jobs-" & Process.GetCurrentProcess().Id)
+    Private Shared ReadOnly Folder As String = TempFolder("file-jobs")
 
     Public Sub New()
         Program.Start()
-        Directory.CreateDirectory(Folder)
-    End Sub
-
-    Private Shared ReadOnly Property Forms As Global.fenvoTec.My.MyProject.MyForms
-        Get
-            Return Global.fenvoTec.My.MyProject.Forms
-        End Get
-    End Property
-
-    Private Shared Function All(Of T As Control)(root As Control) As List(Of T)
-        Dim found As New List(Of T)
-        For Each c As Control In root.Controls
-            If TypeOf c Is T Then found.Add(DirectCast(c, T))
-            found.AddRange(All(Of T)(c))
-        Next
-        Return found
-    End Function
-
-    ''' <summary>Answers the next file dialog with fileName.</summary>
-    Private Shared Sub NextFileDialog(fileName As String)
-        OnDialog = Sub(f)
-                       OnDialog = Nothing
-                       All(Of ComboBox)(f).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = fileName
-                       All(Of Button)(f).First(Function(b) {"Open", "Save"}.Contains(b.Text.Replace("&", ""))).PerformClick()
-                   End Sub
     End Sub
 
     ''' <summary>The PC copy of the ignition table, in ECU units.</summary>

@@ -9,19 +9,13 @@ Public Class GridJobsTests
         Program.Start()
     End Sub
 
-    Private Shared ReadOnly Property Forms As Global.fenvoTec.My.MyProject.MyForms
-        Get
-            Return Global.fenvoTec.My.MyProject.Forms
-        End Get
-    End Property
-
     ''' <summary>Tuning > Ignition Table, then the user clicks into the table (its first cell).</summary>
     Private Shared Function OpenGrid() As frmGrid
         Ui(Sub()
                main.MenuIgnition.PerformClick()
                Dim g As MyDataGridView = main.frmIgnitionGrid.Grid
                Dim cell As Rectangle = g.GetCellDisplayRectangle(0, 0, False)
-               GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g, {New MouseEventArgs(MouseButtons.Left, 1, cell.X + 2, cell.Y + 2, 0)})
+               CallProtected(g, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, cell.X + 2, cell.Y + 2, 0))
            End Sub)
         Assert.Equal(2, Ui(Function() windowWithFocus))
         Return main.frmIgnitionGrid
@@ -40,7 +34,7 @@ Public Class GridJobsTests
 
     ''' <summary>A key pressed in the grid (or in its cell editor), as the form's key handling passes it on.</summary>
     Private Shared Sub PressKey(g As frmGrid, key As Keys)
-        GetType(MyDataGridView).GetMethod("ProcessDialogKey", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g.Grid, New Object() {key})
+        CallProtected(g.Grid, "ProcessDialogKey", key)
     End Sub
 
     ''' <summary>The user types text into the current cell and ends with the key.</summary>
@@ -57,12 +51,6 @@ Public Class GridJobsTests
     Private Shared Function Raw(col As Integer, row As Integer) As Integer
         Return Ui(Function() CInt(arrayData.ignition.raw(col, row)))
     End Function
-
-    ''' <summary>Engine > Quick Find ECU: reads everything back from the unit and restores the windows.</summary>
-    Private Shared Sub QuickFind()
-        Ui(Sub() main.menuFindEcuQuick.PerformClick())
-        Assert.True(Ui(Function() ecuOnline))
-    End Sub
 
     ''' <summary>Runs the test body, then puts the whole table back on the unit as it was.</summary>
     Private Shared Sub KeepingTheTable(body As Action)
@@ -271,10 +259,10 @@ Public Class GridJobsTests
                                          End Sub)
                        Else
                            ' ColorChooser1: the user clicks a colour swatch, then OK.
-                           Dim swatch As Control = AllControls(f).First(Function(c) c.GetType.Name = "SmallColorControl" AndAlso SwatchColor(c).ToArgb <> original.ToArgb)
+                           Dim swatch As Control = All(Of Control)(f).First(Function(c) c.GetType.Name = "SmallColorControl" AndAlso SwatchColor(c).ToArgb <> original.ToArgb)
                            chosen = SwatchColor(swatch)
-                           GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(swatch, {EventArgs.Empty})
-                           AllControls(f).OfType(Of Button).First(Function(b) b.Text = "OK").PerformClick()
+                           CallProtected(swatch, "OnClick", EventArgs.Empty)
+                           All(Of Button)(f).First(Function(b) b.Text = "OK").PerformClick()
                        End If
                    End Sub
         Dim setup = Sub() ClickTracerButton(g, "Setup Tracer")
@@ -307,7 +295,7 @@ Public Class GridJobsTests
         KeepingTheTable(Sub()
                             Ui(Sub() main.menuTuningSlider.PerformClick())
                             Dim bar As TrackBar = Ui(Function() s.Controls.OfType(Of TrackBar).First())
-                            Dim click = Sub(text As String) AllControls(s).OfType(Of Button).First(Function(b) b.Text = text).PerformClick()
+                            Dim click = Sub(text As String) All(Of Button)(s).First(Function(b) b.Text = text).PerformClick()
                             Ui(Sub() bar.Value = 25)
                             Assert.Equal(25, Ui(Function() CInt(sliderIgnitionComp)))
                             Assert.True(Ui(Function() s.Controls.OfType(Of Label).Any(Function(l) l.Text.StartsWith("Ignition Compensation: 2.5"))))
@@ -430,15 +418,6 @@ Public Class GridJobsTests
         End Try
         Assert.Equal(Ui(Function() main.ClientSize.Width), Ui(Function() main.ToolStrip3.Right))
     End Sub
-
-    Private Shared Function AllControls(root As Control) As List(Of Control)
-        Dim found As New List(Of Control)
-        For Each c As Control In root.Controls
-            found.Add(c)
-            found.AddRange(AllControls(c))
-        Next
-        Return found
-    End Function
 
     Private Shared Function AllCells(g As frmGrid) As List(Of DataGridViewCell)
         Return g.Grid.Rows.Cast(Of DataGridViewRow).SelectMany(Function(r) r.Cells.Cast(Of DataGridViewCell)).ToList()

@@ -139,4 +139,54 @@ Public Module Program
         Loop While Now < limit
         Return False
     End Function
+
+    ''' <summary>The program's forms (its My.Forms; Friend as that type is).</summary>
+    Friend ReadOnly Property Forms As Global.fenvoTec.My.MyProject.MyForms
+        Get
+            Return Global.fenvoTec.My.MyProject.Forms
+        End Get
+    End Property
+
+    ''' <summary>Engine > Quick Find ECU: reads everything back from the unit and restores the windows.</summary>
+    Public Sub QuickFind()
+        Ui(Sub() main.menuFindEcuQuick.PerformClick())
+        Assert.True(Ui(Function() frmGlobal.ecuOnline))
+    End Sub
+
+    ''' <summary>Every control of type T under root, in creation order.</summary>
+    Public Function All(Of T As Control)(root As Control) As List(Of T)
+        Dim found As New List(Of T)
+        For Each c As Control In root.Controls
+            If TypeOf c Is T Then found.Add(DirectCast(c, T))
+            found.AddRange(All(Of T)(c))
+        Next
+        Return found
+    End Function
+
+    ''' <summary>Calls a protected method of the control, as the keyboard, mouse or focus change would.</summary>
+    Public Sub CallProtected(c As Control, method As String, arg As Object)
+        GetType(Control).GetMethod(method, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, {arg})
+    End Sub
+
+    ''' <summary>The user types text into a box and leaves it.</summary>
+    Public Sub TypeInto(box As TextBox, text As String)
+        box.Text = text
+        CallProtected(box, "OnLostFocus", EventArgs.Empty)
+    End Sub
+
+    ''' <summary>Answers the next file dialog with fileName.</summary>
+    Public Sub NextFileDialog(fileName As String)
+        OnDialog = Sub(f)
+                       OnDialog = Nothing
+                       All(Of ComboBox)(f).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = fileName
+                       All(Of Button)(f).First(Function(b) {"Open", "Save"}.Contains(b.Text.Replace("&", ""))).PerformClick()
+                   End Sub
+    End Sub
+
+    ''' <summary>Creates a folder for a test area's files under the temp folder, named for this run.</summary>
+    Public Function TempFolder(name As String) As String
+        Dim folder As String = IO.Path.Combine(IO.Path.GetTempPath(), name & "-" & Process.GetCurrentProcess().Id)
+        IO.Directory.CreateDirectory(folder)
+        Return folder
+    End Function
 End Module
