@@ -67,13 +67,11 @@ Public Class frmGetHelp
     End Sub
 
     ''' <summary>
-    ''' The pinout is an MDI child, so this dialog closes first. frmMain.openPinOut is Private,
-    ''' so its two lines are repeated here.
+    ''' The pinout is an MDI child, so this dialog closes first.
     ''' </summary>
     Private Sub pinoutClick(sender As Object, e As EventArgs)
         Me.Close()
-        frmPinout.SetupWindow()
-        frmPinout.BringToFront()
+        frmMain.openPinOut()
     End Sub
 
 End Class

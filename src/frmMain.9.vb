@@ -490,7 +490,7 @@ Partial Public Class frmMain
         frmGetHelp.ShowDialog(Me)
     End Sub
 
-    Private Sub openPinOut()
+    Public Sub openPinOut()
         frmPinout.SetupWindow()
         frmPinout.BringToFront()
     End Sub
