@@ -5,6 +5,7 @@ Imports System.Reflection
 ''' window's own handler, is sent to the stand-in, and must come back the same after Engine >
 ''' Quick Find ECU. Every test puts the unit and the window back as it found them.
 ''' </summary>
+<Collection("Program")>
 Public Class CompJobsTests
     Public Sub New()
         Program.Start()

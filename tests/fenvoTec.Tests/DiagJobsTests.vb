@@ -3,6 +3,7 @@
 ''' stand-in. Modal dialogs are driven from the test while they are showing; file dialogs get the
 ''' file name a user would type. Jobs that reset or reboot the unit find it again afterwards.
 ''' </summary>
+<Collection("Program")>
 Public Class DiagJobsTests
     Implements IDisposable
 

@@ -6,6 +6,7 @@ Imports System.Reflection
 ''' stand-in. File dialogs are answered as a user would (a path typed into the file-name box, then
 ''' Open or Save), colour dialogs with the colour a user would pick.
 ''' </summary>
+<Collection("Program")>
 Public Class DisplayJobsTests
     Private Shared ReadOnly Folder As String = TempFolder("display-jobs")
 

@@ -2,6 +2,7 @@
 ''' The Engine menu jobs, run through the program's own handlers against the ECU stand-in. Each
 ''' change is checked on the screen and read back from the unit with Engine > Quick Find ECU.
 ''' </summary>
+<Collection("Program")>
 Public Class EngineJobsTests
     Public Sub New()
         Program.Start()

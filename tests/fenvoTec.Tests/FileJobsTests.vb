@@ -4,6 +4,7 @@ Imports System.IO
 ''' The File menu jobs, run through the program's own handlers against the ECU stand-in. File
 ''' dialogs are answered as a user would: a path typed into the file-name box, then Open or Save.
 ''' </summary>
+<Collection("Program")>
 Public Class FileJobsTests
     Private Shared ReadOnly Folder As String = TempFolder("file-jobs")
 

@@ -4,6 +4,7 @@
 ''' cells used (rpm columns 18-21, 5850-6825 rpm) lie above the stand-in engine's rpm range, so
 ''' the live red block and the tracer never paint them.
 ''' </summary>
+<Collection("Program")>
 Public Class GridJobsTests
     Public Sub New()
         Program.Start()

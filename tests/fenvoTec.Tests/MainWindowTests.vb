@@ -1,3 +1,4 @@
+<Collection("Program")>
 Public Class MainWindowTests
     Public Sub New()
         Program.Start()

@@ -2,6 +2,20 @@ Imports System.Threading
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
+''' <summary>All test classes share one collection, so the stand-in is stopped after the last test:
+''' the test host may end without running its exit handlers.</summary>
+<CollectionDefinition("Program")>
+Public Class ProgramCollection
+    Implements ICollectionFixture(Of StandInLifetime)
+End Class
+
+Public Class StandInLifetime
+    Implements IDisposable
+    Public Sub Dispose() Implements IDisposable.Dispose
+        StopStandIn()
+    End Sub
+End Class
+
 ''' <summary>
 ''' The running program, started once for all tests through its own start path (My.Application runs
 ''' frmMain), with the ECU stand-in of stubs/ answering on 127.0.0.2. Message boxes and other modal
@@ -23,6 +37,9 @@ Public Module Program
     Public Sub Start()
         SyncLock Messages
             If main IsNot Nothing Then Return
+            ' Each run keeps the program's config file (window places, last folders) apart, so a
+            ' folder that an earlier run saved to and then deleted is not offered to this one.
+            Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", TempFolder("config"))
             StartStandIn()
             Global.fenvoTec.My.MySettings.Default("EcuDirectAddress") = UnitAddress
             Global.fenvoTec.My.MySettings.Default("EcuBroadcastAddress") = UnitAddress
