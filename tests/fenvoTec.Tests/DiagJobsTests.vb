@@ -43,16 +43,13 @@ Public Class DiagJobsTests
     ''' <summary>Opens a modal dialog the way open does, lets use work it, then closes it.</summary>
     Private Sub WithDialog(Of T As Form)(open As Action, use As Action(Of T))
         Dim dialog As T = Nothing
-        OnDialog = Sub(f)
-                       If TypeOf f Is T Then dialog = DirectCast(f, T) Else AnswerFileDialog(f)
-                   End Sub
-        Dim shown As IAsyncResult = main.BeginInvoke(open)
+        OnDialog = Sub(f) If Not TypeOf f Is T Then AnswerFileDialog(f)
         Try
-            Assert.True(WaitFor(Function() dialog IsNot Nothing))
+            dialog = OpenDialog(Of T)(open)
             use(dialog)
         Finally
             Ui(Sub() If dialog IsNot Nothing AndAlso dialog.Visible Then dialog.Close())
-            main.EndInvoke(shown)
+            WaitDialogClosed()
             OnDialog = Nothing
         End Try
     End Sub

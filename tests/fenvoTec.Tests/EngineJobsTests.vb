@@ -19,24 +19,6 @@ Public Class EngineJobsTests
         grid.EndEdit()
     End Sub
 
-    Private Shared dialogDone As Boolean
-
-    ''' <summary>Runs a click that opens a modal dialog and returns the dialog once it shows.</summary>
-    Private Shared Function OpenDialog(Of T As Form)(click As Action) As T
-        dialogDone = False
-        main.BeginInvoke(Sub()
-                             click()
-                             dialogDone = True
-                         End Sub)
-        Assert.True(WaitFor(Function() Application.OpenForms.OfType(Of T).Any(Function(f) f.Visible)))
-        Return Ui(Function() Application.OpenForms.OfType(Of T).First(Function(f) f.Visible))
-    End Function
-
-    ''' <summary>Waits until the click that opened the dialog has returned.</summary>
-    Private Shared Sub WaitDialogClosed()
-        Assert.True(WaitFor(Function() dialogDone))
-    End Sub
-
     <Fact>
     Public Sub FindEcuGoesOnlineLoadsTheDataAndRestoresTheWindows()
         Dim unitRpm As UShort = Ui(Function() engineData.primaryRevLimitRpm)

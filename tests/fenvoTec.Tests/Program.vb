@@ -157,6 +157,21 @@ Public Module Program
         Return False
     End Function
 
+    Private dialogClick As IAsyncResult
+
+    ''' <summary>Runs a click that opens a modal dialog and returns the dialog once it shows.</summary>
+    Public Function OpenDialog(Of T As Form)(click As Action) As T
+        dialogClick = main.BeginInvoke(click)
+        Assert.True(WaitFor(Function() Application.OpenForms.OfType(Of T).Any(Function(f) f.Visible)))
+        Return Ui(Function() Application.OpenForms.OfType(Of T).First(Function(f) f.Visible))
+    End Function
+
+    ''' <summary>Waits until the click that opened the dialog has returned, and throws what it threw.</summary>
+    Public Sub WaitDialogClosed()
+        Assert.True(dialogClick.AsyncWaitHandle.WaitOne(10000))
+        main.EndInvoke(dialogClick)
+    End Sub
+
     ''' <summary>The program's forms (its My.Forms; Friend as that type is).</summary>
     Friend ReadOnly Property Forms As Global.fenvoTec.My.MyProject.MyForms
         Get
