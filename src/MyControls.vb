@@ -189,6 +189,12 @@ Public Class MyDataGridView
         ' The flag is reset on every edit start, so after an edit it tells only whether that edit
         ' ended with Escape.
         _myEscKeyPressedFlag = False
+        ' Mono starts an edit on a click into the current cell without selecting it. As a click
+        ' does on Windows, the edited cell becomes the selection, the region the windows write.
+        If Not Me(e.ColumnIndex, e.RowIndex).Selected Then
+            ClearSelection()
+            Me(e.ColumnIndex, e.RowIndex).Selected = True
+        End If
         MyBase.OnCellBeginEdit(e)
     End Sub
 

@@ -104,7 +104,14 @@ Public Class MyToolStripTextBox
     Public Sub New()
 
         TextBoxTextAlign = HorizontalAlignment.Center
+        ' Mono's tool strip leaves the hosted box 1 pixel wide; it keeps the item's size instead.
+        AutoSize = False
 
+    End Sub
+
+    Protected Overrides Sub OnBoundsChanged()
+        MyBase.OnBoundsChanged()
+        TextBox.Width = Width
     End Sub
 
     Protected Overrides Sub OnKeyPress(ByVal e As System.Windows.Forms.KeyPressEventArgs)

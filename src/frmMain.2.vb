@@ -144,6 +144,35 @@ Partial Public Class frmMain
         End If
     End Sub
 
+    Private layoutActiveChild As Form
+
+    ''' <summary>
+    ''' Nor does Mono raise MdiChildActivate when a click brings a child to the front, or when the
+    ''' active child is hidden and the next one takes its place. The MDI area lays its children out
+    ''' on each of those changes, so there a child newly in front is activated, once the change is
+    ''' done.
+    ''' </summary>
+    Private Sub mdiArea_Layout(ByVal sender As Object, ByVal e As LayoutEventArgs)
+        If ActiveMdiChild IsNot layoutActiveChild AndAlso IsHandleCreated Then
+            layoutActiveChild = ActiveMdiChild
+            BeginInvoke(New EventHandler(AddressOf frmMain_MdiChildActivate), Me, EventArgs.Empty)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Mono raises no ResizeEnd for a child moved or resized inside the main window, where each
+    ''' child saves its place, and it closes the children before frmMain's FormClosing. When the
+    ''' main window is asked to close (WM_CLOSE), the visible children save their place first.
+    ''' </summary>
+    Protected Overrides Sub WndProc(ByRef m As Message)
+        If m.Msg = &H10 Then
+            For Each child As Form In MdiChildren
+                If child.Visible Then GetType(Form).GetMethod("OnResizeEnd", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(child, New Object() {EventArgs.Empty})
+            Next
+        End If
+        MyBase.WndProc(m)
+    End Sub
+
     ''' <summary>
     ''' Reads an ignition table written by ExportDataToCsvFile: the title, the load type, the RPM
     ''' row, then one row per load with the values from the third field on. The table is changed

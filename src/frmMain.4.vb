@@ -175,6 +175,7 @@ End Sub
         okToCheckForErrorsFlag = False
         Dim myColor As Drawing.Color
 
+        AddHandler Controls.OfType(Of MdiClient).First().Layout, AddressOf mdiArea_Layout
         ToolStripContainer1.Dock = DockStyle.Top
         ' Keeps the container just 4 pixels taller than its toolbar.
         ToolStripContainer1.Height = ToolStrip1.Height + 4

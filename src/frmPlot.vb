@@ -1440,7 +1440,7 @@ Public Class frmPlot
         If (dataFile.ShowDialog(Me) = DialogResult.OK) Then
 
             Dim filePath As String = dataFile.FileName
-            frmGlobal.dataDirectory = System.IO.Path.GetDirectoryName(filePath)
+            frmGlobal.dataDirectory = System.IO.Path.GetDirectoryName(filePath) & "\"
 
             Dim sw As StreamWriter = New StreamWriter(filePath)
             Using sw

@@ -11,8 +11,8 @@ Module EcuState
     Public hourBase As Double                        ' the hour meter is clock - hourBase seconds
     Public userHourBase As Double
 
-    ' {payload offset, ReadOther reply offset, length} triplets per write block (§7 of the protocol
-    ' notes, checked against ReadOther E:2467 and the Write* functions).
+    ' {payload offset, ReadOther reply offset, length} triplets per write block, from the offsets
+    ' the Write* functions of src/frmEthernet.vb fill and its ReadOther reads.
     Private ReadOnly SetupMap() As Integer = {0, 5, 2, 2, 7, 1, 3, 8, 3, 6, 11, 4, 10, 15, 4, 16, 21, 1, 55, 22, 1,
         58, 24, 1, 20, 25, 3, 24, 29, 4, 30, 33, 1, 31, 34, 4, 35, 40, 1, 28, 47, 2, 45, 50, 1, 48, 53, 1, 50, 55, 2,
         80, 61, 1, 78, 64, 1, 76, 65, 2, 71, 67, 4, 75, 71, 1, 120, 72, 1, 302, 73, 6, 103, 79, 4, 308, 83, 2, 2, 87, 1,

@@ -303,6 +303,61 @@ Public Class DisplayJobsTests
         Assert.Equal(Ui(Function() saveWindow(frmMainWindowNumber).width), Ui(Function() main.Width))
     End Sub
 
+    ''' <summary>A window brought to the front closes with Close Current Window, then the one in front after it.</summary>
+    <Fact>
+    Public Sub CloseCurrentWindowClosesTheWindowInFrontThenTheNext()
+        Dim display As frmDisplay = Ui(Function() main.frmDisplayArray(0))
+        Try
+            Ui(Sub()
+                   main.MenuSystemColors.PerformClick()
+                   main.menuDisplay0.PerformClick()
+               End Sub)
+            Ui(Sub() main.menuCloseCurrentWindow.PerformClick())
+            Assert.False(Ui(Function() display.Visible))
+            Assert.True(Ui(Function() Forms.frmSystemColors.Visible))
+            Ui(Sub() main.menuCloseCurrentWindow.PerformClick())
+            Assert.False(Ui(Function() Forms.frmSystemColors.Visible))
+        Finally
+            Ui(Sub() main.menuDisplay0.PerformClick())
+        End Try
+    End Sub
+
+    ''' <summary>A window moved and resized inside the main window keeps that place when Exit is cancelled.</summary>
+    <Fact>
+    Public Sub MovedWindowsAreKeptWhenTheMainWindowCloses()
+        Dim factors As frmFactors = Ui(Function() main.frmIgnitionFactors)
+        Dim changed As Boolean = Ui(Function() dataChangedFlag)
+        Dim moved As Rectangle, before As windowType
+        Try
+            Ui(Sub()
+                   main.MenuIgnitionFactor.PerformClick()
+                   before = saveWindow(frmIgnitionFactorsWindowNumber)
+                   factors.Bounds = New Rectangle(factors.Left - 40, factors.Top + 60, factors.Width + 30, factors.Height + 20)
+                   dataChangedFlag = True
+               End Sub)
+            ' A move made by code ends in ResizeEnd here once the display server answers; a user's
+            ' drag inside the main window does not, and leaves the place saved before.
+            WaitFor(Function() saveWindow(frmIgnitionFactorsWindowNumber).left = factors.Left, 5)
+            moved = Ui(Function() factors.Bounds)
+            Ui(Sub() saveWindow(frmIgnitionFactorsWindowNumber) = before)
+            Messages.Clear()
+            Answers.Enqueue("Cancel")
+            Ui(Sub() main.ExitToolStripMenuItem.PerformClick())
+            Assert.Equal({"ECU Data has Changed! Save it?"}, Messages.ToArray())
+            ' The place kept for the config file, and the window put back there.
+            Dim kept As windowType = Ui(Function() saveWindow(frmIgnitionFactorsWindowNumber))
+            Assert.Equal(moved, New Rectangle(kept.left, kept.top, kept.width, kept.height))
+            Assert.True(Ui(Function() factors.Visible))
+            Assert.Equal(moved, Ui(Function() factors.Bounds))
+        Finally
+            Answers.Clear()
+            Ui(Sub()
+                   dataChangedFlag = changed
+                   main.menuResetWindowPositions.PerformClick()
+               End Sub)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub CopyDisplayToClipboardThenPrintIt()
         Messages.Clear()
@@ -492,6 +547,28 @@ Public Class DisplayJobsTests
     End Sub
 
     ' ---------------------------------------------------------------- log viewer
+
+    <Fact>
+    Public Sub AfterAnExportViewSelectedSavesTheRunInTheDataFolder()
+        Dim logs As String = Ui(Function() dataDirectory)
+        Dim csv As String = Path.Combine(Folder, "export.csv")
+        Try
+            Dim log As frmDataAcqSetup = RecordRun(1)
+            Ui(Sub() ButtonOf(log, "View Last").PerformClick())
+            NextFileDialog(csv)
+            Ui(Sub() Forms.frmPlot.menuExportData.PerformClick())
+            Ui(Sub()
+                   All(Of ListView)(log)(0).Items(0).Selected = True
+                   ButtonOf(log, "View Selected").PerformClick()
+               End Sub)
+            Dim viewed As String = Ui(Function() Forms.frmPlot.Text).Replace("\", "/")
+            Assert.StartsWith(Path.Combine(Folder, Ui(Function() RunList(log)(0))), viewed)
+            Assert.Contains(Path.GetFileNameWithoutExtension(viewed), Ui(Function() PcList(log).Items.Cast(Of ListViewItem).Select(Function(i) i.Text).ToList()))
+        Finally
+            File.Delete(csv)
+            CleanLog(logs)
+        End Try
+    End Sub
 
     <Fact>
     Public Sub LogViewerZoomsMovesCursorsRescalesRecoloursAndExports()

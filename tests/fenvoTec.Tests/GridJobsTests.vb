@@ -14,6 +14,8 @@ Public Class GridJobsTests
     Private Shared Function OpenGrid() As frmGrid
         Ui(Sub()
                main.MenuIgnition.PerformClick()
+               ' The click brings the table to the front, over the Engine Data window the menu opened.
+               main.frmIgnitionGrid.Activate()
                Dim g As MyDataGridView = main.frmIgnitionGrid.Grid
                Dim cell As Rectangle = g.GetCellDisplayRectangle(0, 0, False)
                CallProtected(g, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, cell.X + 2, cell.Y + 2, 0))
@@ -89,6 +91,29 @@ Public Class GridJobsTests
                         End Sub)
     End Sub
 
+    ''' <summary>
+    ''' A click on the current cell after the window cleared its selection starts the edit with
+    ''' nothing selected: the value goes to that cell only, not to the region edited before.
+    ''' </summary>
+    <Fact>
+    Public Sub AnEditBegunOnTheCurrentCellWithNothingSelectedChangesThatCellOnly()
+        KeepingTheTable(Sub()
+                            Dim g As frmGrid = OpenGrid()
+                            Dim before As Integer = Raw(18, 20)
+                            Ui(Sub()
+                                   SelectCells(g, 18, 20, 19, 21)
+                                   TypeIntoCell(g, "5", Keys.Escape)
+                                   g.Grid.CurrentCell = g.Grid(20, 22)
+                                   g.Grid.ClearSelection()
+                                   TypeIntoCell(g, "25", Keys.Enter)
+                               End Sub)
+                            Assert.Equal("25.0", Cell(g, 20, 22))
+                            QuickFind()
+                            Assert.Equal(90, Raw(20, 22))
+                            Assert.Equal(before, Raw(18, 20))
+                        End Sub)
+    End Sub
+
     <Fact>
     Public Sub EscapeLeavesTheCellUntouched()
         KeepingTheTable(Sub()
@@ -125,10 +150,14 @@ Public Class GridJobsTests
                             Dim start As Single = Ui(Function() arrayData.ignition.cal(18, 20))
                             Ui(Sub()
                                    Assert.True(main.ToolStrip2.Visible)
+                                   ' The factor boxes are as wide as drawn, so a user can type into them.
+                                   For Each box As ToolStripTextBox In {main.ToolStripAddSubText, main.ToolStripMultDivideText, main.ToolStripAfrText}
+                                       Assert.Equal(box.Width, box.TextBox.Width)
+                                   Next
                                    SelectCells(g, 18, 20, 19, 20)
-                                   main.ToolStripAddSubText.Text = "3"
+                                   TypeInto(main.ToolStripAddSubText.TextBox, "3")
                                    main.ToolStripAddButton.PerformClick()
-                                   main.ToolStripMultDivideText.Text = "2"
+                                   TypeInto(main.ToolStripMultDivideText.TextBox, "2")
                                    main.ToolStripDivideButton.PerformClick()
                                End Sub)
                             QuickFind()
