@@ -133,29 +133,19 @@ Partial Public Class frmMain
         If Not setupFlag Then reDraw()
     End Sub
 
-    ''' <summary>
-    ''' Mono raises an MDI child's Activated only when the child is first shown; switching to a
-    ''' child brings at most the Deactivate of the one left. The Activated of the child now active
-    ''' is raised here, so it sets windowWithFocus as it does on Windows.
-    ''' </summary>
-    Private Sub frmMain_MdiChildActivate(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.MdiChildActivate
-        If ActiveMdiChild IsNot Nothing Then
-            GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(ActiveMdiChild, New Object() {EventArgs.Empty})
-        End If
-    End Sub
-
-    Private layoutActiveChild As Form
+    Private childInFront As Form
 
     ''' <summary>
-    ''' Nor does Mono raise MdiChildActivate when a click brings a child to the front, or when the
-    ''' active child is hidden and the next one takes its place. The MDI area lays its children out
-    ''' on each of those changes, so there a child newly in front is activated, once the change is
-    ''' done.
+    ''' Mono raises an MDI child's Activated only when the child is first shown, and MdiChildActivate
+    ''' only for some changes of the active child: not when a click brings a child to the front, nor
+    ''' when the active child is hidden and the next one takes its place. The MDI area lays its
+    ''' children out on each of those changes, so there the Activated of a child newly in front is
+    ''' raised, once the change is done, and it sets windowWithFocus as it does on Windows.
     ''' </summary>
     Private Sub mdiArea_Layout(ByVal sender As Object, ByVal e As LayoutEventArgs)
-        If ActiveMdiChild IsNot layoutActiveChild AndAlso IsHandleCreated Then
-            layoutActiveChild = ActiveMdiChild
-            BeginInvoke(New EventHandler(AddressOf frmMain_MdiChildActivate), Me, EventArgs.Empty)
+        If ActiveMdiChild IsNot childInFront AndAlso IsHandleCreated Then
+            childInFront = ActiveMdiChild
+            BeginInvoke(New Action(Sub() If ActiveMdiChild IsNot Nothing Then RaiseFormEvent(ActiveMdiChild, "OnActivated")))
         End If
     End Sub
 
@@ -167,10 +157,15 @@ Partial Public Class frmMain
     Protected Overrides Sub WndProc(ByRef m As Message)
         If m.Msg = &H10 Then
             For Each child As Form In MdiChildren
-                If child.Visible Then GetType(Form).GetMethod("OnResizeEnd", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(child, New Object() {EventArgs.Empty})
+                If child.Visible Then RaiseFormEvent(child, "OnResizeEnd")
             Next
         End If
         MyBase.WndProc(m)
+    End Sub
+
+    ''' <summary>Raises an event of a child window through its protected On... method.</summary>
+    Private Shared Sub RaiseFormEvent(child As Form, onMethod As String)
+        GetType(Form).GetMethod(onMethod, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(child, New Object() {EventArgs.Empty})
     End Sub
 
     ''' <summary>
