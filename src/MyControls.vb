@@ -185,6 +185,39 @@ Public Class MyDataGridView
         End If
     End Sub
 
+    ''' <summary>
+    ''' Mono begins an edit when a click lands on the current cell, before the click narrows the
+    ''' selection. As on Windows, a plain click makes the clicked cell the only selection first.
+    ''' </summary>
+    Protected Overrides Sub OnMouseDown(e As MouseEventArgs)
+        Dim hit As HitTestInfo = HitTest(e.X, e.Y)
+        If e.Button = MouseButtons.Left AndAlso ModifierKeys = Keys.None AndAlso hit.Type = DataGridViewHitTestType.Cell AndAlso
+            CurrentCellAddress = New Point(hit.ColumnIndex, hit.RowIndex) Then
+            ClearSelection()
+            Me(hit.ColumnIndex, hit.RowIndex).Selected = True
+        End If
+        MyBase.OnMouseDown(e)
+    End Sub
+
+    Private keyBeginsNoEdit As Boolean
+
+    ''' <summary>
+    ''' Mono's grid begins an edit on every message of a letter or digit key: its key-up, and one
+    ''' held with Alt or Ctrl (a menu shortcut). On Windows only a plain key press begins one.
+    ''' </summary>
+    Protected Overrides Function ProcessKeyEventArgs(ByRef m As Message) As Boolean
+        keyBeginsNoEdit = m.Msg <> &H100 OrElse (ModifierKeys And (Keys.Alt Or Keys.Control)) <> Keys.None
+        Try
+            Return MyBase.ProcessKeyEventArgs(m)
+        Finally
+            keyBeginsNoEdit = False
+        End Try
+    End Function
+
+    Public Overrides Function BeginEdit(selectAll As Boolean) As Boolean
+        Return Not keyBeginsNoEdit AndAlso MyBase.BeginEdit(selectAll)
+    End Function
+
     Protected Overrides Sub OnCellBeginEdit(e As DataGridViewCellCancelEventArgs)
         ' The flag is reset on every edit start, so after an edit it tells only whether that edit
         ' ended with Escape.

@@ -140,32 +140,32 @@ Partial Public Class frmMain
     ''' only for some changes of the active child: not when a click brings a child to the front, nor
     ''' when the active child is hidden and the next one takes its place. The MDI area lays its
     ''' children out on each of those changes, so there the Activated of a child newly in front is
-    ''' raised, once the change is done, and it sets windowWithFocus as it does on Windows.
+    ''' raised, once the change is done, and it sets windowWithFocus as it does on Windows. A child
+    ''' shown again Mono leaves below the others, though it is the one in front: it is raised too.
     ''' </summary>
     Private Sub mdiArea_Layout(ByVal sender As Object, ByVal e As LayoutEventArgs)
         If ActiveMdiChild IsNot childInFront AndAlso IsHandleCreated Then
             childInFront = ActiveMdiChild
-            BeginInvoke(New Action(Sub() If ActiveMdiChild IsNot Nothing Then RaiseFormEvent(ActiveMdiChild, "OnActivated")))
+            BeginInvoke(New Action(Sub()
+                                       If ActiveMdiChild Is Nothing Then Return
+                                       CallFormMethod(ActiveMdiChild, "UpdateZOrder")
+                                       CallFormMethod(ActiveMdiChild, "OnActivated", EventArgs.Empty)
+                                   End Sub))
         End If
     End Sub
 
     ''' <summary>
-    ''' Mono raises no ResizeEnd for a child moved or resized inside the main window, where each
-    ''' child saves its place, and it closes the children before frmMain's FormClosing. When the
-    ''' main window is asked to close (WM_CLOSE), the visible children save their place first.
+    ''' Mono raises no ResizeEnd when the user has moved or resized a child inside the main window,
+    ''' where each child saves its place: its window manager lets go of the mouse, then sets the
+    ''' new place. So when a child loses the mouse, its ResizeEnd is raised once that is done.
     ''' </summary>
-    Protected Overrides Sub WndProc(ByRef m As Message)
-        If m.Msg = &H10 Then
-            For Each child As Form In MdiChildren
-                If child.Visible Then RaiseFormEvent(child, "OnResizeEnd")
-            Next
-        End If
-        MyBase.WndProc(m)
+    Private Sub mdiArea_ControlAdded(ByVal sender As Object, ByVal e As ControlEventArgs)
+        AddHandler e.Control.MouseCaptureChanged, Sub(child, args) BeginInvoke(New Action(Sub() CallFormMethod(CType(child, Form), "OnResizeEnd", EventArgs.Empty)))
     End Sub
 
-    ''' <summary>Raises an event of a child window through its protected On... method.</summary>
-    Private Shared Sub RaiseFormEvent(child As Form, onMethod As String)
-        GetType(Form).GetMethod(onMethod, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(child, New Object() {EventArgs.Empty})
+    ''' <summary>Calls a protected method of a child window, such as the On... method of an event.</summary>
+    Private Shared Sub CallFormMethod(child As Form, method As String, ParamArray args() As Object)
+        GetType(Form).GetMethod(method, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(child, args)
     End Sub
 
     ''' <summary>

@@ -1,5 +1,6 @@
 Imports System.IO
 Imports System.Reflection
+Imports System.Runtime.InteropServices
 
 ''' <summary>
 ''' The Display menu and Data Log jobs, run through the program's own handlers against the ECU
@@ -322,39 +323,75 @@ Public Class DisplayJobsTests
         End Try
     End Sub
 
-    ''' <summary>A window moved and resized inside the main window keeps that place when Exit is cancelled.</summary>
+    Private Shared ReadOnly XDisplay As IntPtr = XOpenDisplay(IntPtr.Zero)
+
+    <DllImport("libX11")>
+    Private Shared Function XOpenDisplay(name As IntPtr) As IntPtr
+    End Function
+
+    <DllImport("libX11")>
+    Private Shared Function XQueryTree(display As IntPtr, window As IntPtr, ByRef root As IntPtr, ByRef parent As IntPtr, ByRef children As IntPtr, ByRef count As Integer) As Integer
+    End Function
+
+    ''' <summary>
+    ''' Whether the display server shows the child window above all others: its frame (the parent
+    ''' of its handle) is the last in the list of the frames, bottom first.
+    ''' </summary>
+    Private Shared Function ShownInFront(child As Form) As Boolean
+        Dim root, frame, area, children As IntPtr, count As Integer
+        XQueryTree(XDisplay, child.Handle, root, frame, children, count)
+        XQueryTree(XDisplay, frame, root, area, children, count)
+        XQueryTree(XDisplay, area, root, area, children, count)
+        Return Marshal.ReadIntPtr(children, (count - 1) * IntPtr.Size) = frame
+    End Function
+
+    ''' <summary>A window opened over the ignition table, closed and opened again comes up in front.</summary>
     <Fact>
-    Public Sub MovedWindowsAreKeptWhenTheMainWindowCloses()
+    Public Sub AWindowOpenedAgainComesUpInFront()
+        Dim display As frmDisplay = Ui(Function() main.frmDisplayArray(1))
+        Try
+            Ui(Sub() main.MenuIgnition.PerformClick())
+            Ui(Sub() main.menuDisplay1.PerformClick())
+            Ui(Sub() main.menuCloseCurrentWindow.PerformClick())
+            Ui(Sub() main.menuDisplay1.PerformClick())
+            Assert.True(WaitFor(Function() ShownInFront(display), 3))
+        Finally
+            Ui(Sub() display.Visible = False)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' A window the user moved and resized inside the main window opens there again once closed,
+    ''' and that place is the one the config file keeps.
+    ''' </summary>
+    <Fact>
+    Public Sub AMovedWindowOpensAgainWhereItWasLeft()
         Dim factors As frmFactors = Ui(Function() main.frmIgnitionFactors)
-        Dim changed As Boolean = Ui(Function() dataChangedFlag)
         Dim moved As Rectangle, before As windowType
         Try
             Ui(Sub()
                    main.MenuIgnitionFactor.PerformClick()
                    before = saveWindow(frmIgnitionFactorsWindowNumber)
                    factors.Bounds = New Rectangle(factors.Left - 40, factors.Top + 60, factors.Width + 30, factors.Height + 20)
-                   dataChangedFlag = True
                End Sub)
             ' A move made by code ends in ResizeEnd here once the display server answers; a user's
             ' drag inside the main window does not, and leaves the place saved before.
             WaitFor(Function() saveWindow(frmIgnitionFactorsWindowNumber).left = factors.Left, 5)
             moved = Ui(Function() factors.Bounds)
-            Ui(Sub() saveWindow(frmIgnitionFactorsWindowNumber) = before)
-            Messages.Clear()
-            Answers.Enqueue("Cancel")
-            Ui(Sub() main.ExitToolStripMenuItem.PerformClick())
-            Assert.Equal({"ECU Data has Changed! Save it?"}, Messages.ToArray())
-            ' The place kept for the config file, and the window put back there.
+            ' The drag ends as Mono's window manager ends it: the window lets go of the mouse.
+            Ui(Sub()
+                   saveWindow(frmIgnitionFactorsWindowNumber) = before
+                   factors.Capture = True
+                   factors.Capture = False
+               End Sub)
+            Ui(Sub() main.menuCloseCurrentWindow.PerformClick())
+            Assert.False(Ui(Function() factors.Visible))
             Dim kept As windowType = Ui(Function() saveWindow(frmIgnitionFactorsWindowNumber))
             Assert.Equal(moved, New Rectangle(kept.left, kept.top, kept.width, kept.height))
-            Assert.True(Ui(Function() factors.Visible))
+            Ui(Sub() main.MenuIgnitionFactor.PerformClick())
             Assert.Equal(moved, Ui(Function() factors.Bounds))
         Finally
-            Answers.Clear()
-            Ui(Sub()
-                   dataChangedFlag = changed
-                   main.menuResetWindowPositions.PerformClick()
-               End Sub)
+            Ui(Sub() main.menuResetWindowPositions.PerformClick())
         End Try
     End Sub
 

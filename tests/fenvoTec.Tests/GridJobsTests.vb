@@ -114,6 +114,49 @@ Public Class GridJobsTests
                         End Sub)
     End Sub
 
+    ''' <summary>
+    ''' After a block is filled, a click on its current cell edits that cell alone: the click
+    ''' narrows the selection before Mono begins the edit.
+    ''' </summary>
+    <Fact>
+    Public Sub AClickOnTheCurrentCellOfABlockEditsThatCellOnly()
+        KeepingTheTable(Sub()
+                            Dim g As frmGrid = OpenGrid()
+                            Ui(Sub()
+                                   SelectCells(g, 18, 20, 19, 21)
+                                   TypeIntoCell(g, "25", Keys.Enter)
+                                   Dim cell As Rectangle = g.Grid.GetCellDisplayRectangle(18, 20, False)
+                                   CallProtected(g.Grid, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, cell.X + 2, cell.Y + 2, 0))
+                                   g.Grid.EditingControl.Text = "30"
+                                   PressKey(g, Keys.Enter)
+                               End Sub)
+                            QuickFind()
+                            Assert.Equal("30.0", Cell(g, 18, 20))
+                            Assert.Equal(90, Raw(19, 21))
+                        End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' A menu shortcut's key messages (Alt+A's press and its release) begin no edit in the
+    ''' table; a plain key press does.
+    ''' </summary>
+    <Fact>
+    Public Sub OnlyAPlainKeyPressBeginsAnEdit()
+        Dim g As frmGrid = OpenGrid()
+        Dim editing As New List(Of Boolean)
+        Ui(Sub()
+               SelectCells(g, 20, 22, 20, 22)
+               For Each key As Message In {Message.Create(g.Grid.Handle, &H104, New IntPtr(Keys.A), IntPtr.Zero),
+                                           Message.Create(g.Grid.Handle, &H101, New IntPtr(Keys.A), IntPtr.Zero),
+                                           Message.Create(g.Grid.Handle, &H100, New IntPtr(Keys.D5), IntPtr.Zero)}
+                   GetType(Control).GetMethod("WndProc", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g.Grid, {key})
+                   editing.Add(g.Grid.IsCurrentCellInEditMode)
+               Next
+               PressKey(g, Keys.Escape)
+           End Sub)
+        Assert.Equal({False, False, True}, editing.ToArray())
+    End Sub
+
     <Fact>
     Public Sub EscapeLeavesTheCellUntouched()
         KeepingTheTable(Sub()
