@@ -239,6 +239,14 @@ Public Class MyDataGridView
             EndEdit()
             Return True
         End If
+        ' Escape cancels the edit; Mono's grid then raises no CellEndEdit and leaves the keyboard
+        ' on the closed edit box, where Windows raises the event and gives the grid the keys back.
+        If keyData = Keys.Escape AndAlso IsCurrentCellInEditMode Then
+            MyBase.ProcessDialogKey(keyData)
+            OnCellEndEdit(New DataGridViewCellEventArgs(CurrentCell.ColumnIndex, CurrentCell.RowIndex))
+            Focus()
+            Return True
+        End If
         Return MyBase.ProcessDialogKey(keyData)
     End Function
 

@@ -167,6 +167,9 @@ Public Class GridJobsTests
                                    TypeIntoCell(g, "5", Keys.Escape)
                                End Sub)
                             Assert.Equal(before, Cell(g, 20, 22))
+                            ' The edit's white background gives way to the table's colour, and the keys go to the table again.
+                            Assert.Equal(Ui(Function() g.getGridColor(20, 22)), Ui(Function() g.Grid(20, 22).Style.BackColor))
+                            Assert.True(Ui(Function() g.Grid.Focused))
                             QuickFind()
                             Assert.Equal(before, Cell(g, 20, 22))
                         End Sub)
