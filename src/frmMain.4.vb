@@ -175,8 +175,9 @@ End Sub
         okToCheckForErrorsFlag = False
         Dim myColor As Drawing.Color
 
-        AddHandler Controls.OfType(Of MdiClient).First().Layout, AddressOf mdiArea_Layout
-        AddHandler Controls.OfType(Of MdiClient).First().ControlAdded, AddressOf mdiArea_ControlAdded
+        Dim mdiArea As MdiClient = Controls.OfType(Of MdiClient).First()
+        AddHandler mdiArea.Layout, AddressOf mdiArea_Layout
+        AddHandler mdiArea.ControlAdded, AddressOf mdiArea_ControlAdded
         ToolStripContainer1.Dock = DockStyle.Top
         ' Keeps the container just 4 pixels taller than its toolbar.
         ToolStripContainer1.Height = ToolStrip1.Height + 4

@@ -16,13 +16,17 @@ Public Class GridJobsTests
                main.MenuIgnition.PerformClick()
                ' The click brings the table to the front, over the Engine Data window the menu opened.
                main.frmIgnitionGrid.Activate()
-               Dim g As MyDataGridView = main.frmIgnitionGrid.Grid
-               Dim cell As Rectangle = g.GetCellDisplayRectangle(0, 0, False)
-               CallProtected(g, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, cell.X + 2, cell.Y + 2, 0))
+               ClickCell(main.frmIgnitionGrid, 0, 0)
            End Sub)
         Assert.Equal(2, Ui(Function() windowWithFocus))
         Return main.frmIgnitionGrid
     End Function
+
+    ''' <summary>A plain left click into the cell.</summary>
+    Private Shared Sub ClickCell(g As frmGrid, col As Integer, row As Integer)
+        Dim cell As Rectangle = g.Grid.GetCellDisplayRectangle(col, row, False)
+        CallProtected(g.Grid, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, cell.X + 2, cell.Y + 2, 0))
+    End Sub
 
     ''' <summary>Selects the cells of columns col1..col2 and rows row1..row2, the current cell first.</summary>
     Private Shared Sub SelectCells(g As frmGrid, col1 As Integer, row1 As Integer, col2 As Integer, row2 As Integer)
@@ -125,8 +129,7 @@ Public Class GridJobsTests
                             Ui(Sub()
                                    SelectCells(g, 18, 20, 19, 21)
                                    TypeIntoCell(g, "25", Keys.Enter)
-                                   Dim cell As Rectangle = g.Grid.GetCellDisplayRectangle(18, 20, False)
-                                   CallProtected(g.Grid, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, cell.X + 2, cell.Y + 2, 0))
+                                   ClickCell(g, 18, 20)
                                    g.Grid.EditingControl.Text = "30"
                                    PressKey(g, Keys.Enter)
                                End Sub)
@@ -149,7 +152,7 @@ Public Class GridJobsTests
                For Each key As Message In {Message.Create(g.Grid.Handle, &H104, New IntPtr(Keys.A), IntPtr.Zero),
                                            Message.Create(g.Grid.Handle, &H101, New IntPtr(Keys.A), IntPtr.Zero),
                                            Message.Create(g.Grid.Handle, &H100, New IntPtr(Keys.D5), IntPtr.Zero)}
-                   GetType(Control).GetMethod("WndProc", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g.Grid, {key})
+                   CallProtected(g.Grid, "WndProc", key)
                    editing.Add(g.Grid.IsCurrentCellInEditMode)
                Next
                PressKey(g, Keys.Escape)
