@@ -10,6 +10,7 @@ Public Class MyComboBox
 
     Private Sub MyComboBox_DropDown(sender As Object, e As System.EventArgs) Handles Me.DropDown
         _dropDownFlag = True
+        _onMouseWheel = False
     End Sub
 
     Private Sub MyComboBox_DropDownClosed(sender As Object, e As System.EventArgs) Handles Me.DropDownClosed
@@ -311,6 +312,13 @@ Public Class MyDataGridView
             MyBase.OnCellPainting(e)
         End If
 
+        backGroundColorBrush.Dispose()
+        myGridPen.Dispose()
+        myGridColor.Dispose()
+        myFrmBckColor.Dispose()
+        myFormat.Dispose()
+        myForeColor.Dispose()
+
     End Sub
 
     Private Sub MyDataGridView_EditingControlShowing(sender As Object,
@@ -319,6 +327,7 @@ Public Class MyDataGridView
         Dim tb As TextBox = DirectCast(e.Control, TextBox)
         ' DirectCast throws if a column's editing control is not a TextBox, so every editable
         ' column must be a text column.
+        RemoveHandler tb.KeyPress, AddressOf TextBox_KeyPress
         AddHandler tb.KeyPress, AddressOf TextBox_KeyPress
     End Sub
 
