@@ -40,6 +40,7 @@ Public Class MyFrameBox
         borderPen.Alignment = Drawing2D.PenAlignment.Inset
         borderPen.LineJoin = Drawing2D.LineJoin.Round
         e.Graphics.DrawRectangle(borderPen, borderRect)
+        borderPen.Dispose()
 
         ' This fill must come after DrawRectangle: it paints over the border behind the caption,
         ' and the caption is then drawn on top.
@@ -47,9 +48,13 @@ Public Class MyFrameBox
         cutRect.X = cutRect.X + 6
         cutRect.Width = CInt(tSize.Width + 4)
         cutRect.Height = CInt(tSize.Height)
-        e.Graphics.FillRectangle(New SolidBrush(Me.BackColor), cutRect)
+        Using backBrush As New SolidBrush(Me.BackColor)
+            e.Graphics.FillRectangle(backBrush, cutRect)
+        End Using
 
-        e.Graphics.DrawString(Me.Text, Me.Font, New SolidBrush(Me.ForeColor), cutRect)
+        Using foreBrush As New SolidBrush(Me.ForeColor)
+            e.Graphics.DrawString(Me.Text, Me.Font, foreBrush, cutRect)
+        End Using
 
     End Sub
 
@@ -304,7 +309,7 @@ Public Class MyTextBox
     Public ReadOnly Property IntValue() As Integer
         Get
             ' This reads the displayed text, not myValue.
-            Return Integer.Parse(Me.Text)
+            Return CInt(Single.Parse(Me.Text))
         End Get
     End Property
 
