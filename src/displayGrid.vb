@@ -88,6 +88,11 @@ Public Class displayGrid : Inherits DataGridView
             ' cell with only its background and borders.
             e.Graphics.DrawString(e.Value, e.CellStyle.Font, ForeColorBrush, e.CellBounds, Style)
         Catch
+        Finally
+            BackColorBrush.Dispose()
+            ForeColorBrush.Dispose()
+            Style.Dispose()
+            Penguin.Dispose()
         End Try
         ' Handled is set before any drawing and nothing here clears it, so the base painter does
         ' not run, even when drawing throws.
