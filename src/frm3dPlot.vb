@@ -825,6 +825,7 @@ Public Class frm3dPlot
                                 brush = New SolidBrush(frmGlobal.arrayData.ignition.backgroundColor(i, CInt(frmGlobal.LOAD_INDEX_MAX - j)))
                             End If
                             graph.FillEllipse(brush, x1 - spinDirectionAngle, y1 - spinDirectionAngle, 2 * spinDirectionAngle, 2 * spinDirectionAngle)
+                            brush.Dispose()
                     End Select
                 Next
             Next
@@ -944,6 +945,12 @@ Public Class frm3dPlot
             Case Else
                 Debug.Print("fix this")
         End Select
+
+        redPen.Dispose()
+        greenPen.Dispose()
+        cyanPen.Dispose()
+        bluePen.Dispose()
+        pen.Dispose()
     End Sub
 
     ''' <summary>
@@ -1026,11 +1033,13 @@ Public Class frm3dPlot
             End If
         End If
 
-        ' Clears the axis and hint texts for every type. The next DrawSurface restores them
+        ' Clears the axis and hint texts for the graph window. The next DrawSurface restores them
         ' through setupLables.
-        Label2.Text = ""
-        Label3.Text = ""
-        Label4.Text = ""
+        If dataTypeFlag = GRAPH_TYPE Then
+            Label2.Text = ""
+            Label3.Text = ""
+            Label4.Text = ""
+        End If
     End Sub
 
     Sub setupLables()
