@@ -139,7 +139,10 @@ Public Class frmBrowser
     Private Sub zoomMinusButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles zoomMinusButton.Click
         ' Each click scales by 1.1, e.g. 100% to 110% to 121%. The box shows the rounded whole
         ' percentage.
-        rtb.ZoomFactor = rtb.ZoomFactor / 1.1
+        Try
+            rtb.ZoomFactor = rtb.ZoomFactor / 1.1
+        Catch ex As ArgumentOutOfRangeException
+        End Try
         ZoomTextBox.Text = (rtb.ZoomFactor * 100).ToString("F0") & "%"
     End Sub
 
@@ -189,7 +192,10 @@ Public Class frmBrowser
                 fValue = rtb.ZoomFactor * 100
             End Try
         End If
-        rtb.ZoomFactor = fValue / 100
+        Try
+            rtb.ZoomFactor = fValue / 100
+        Catch ex As ArgumentOutOfRangeException
+        End Try
         ZoomTextBox.Text = (rtb.ZoomFactor * 100).ToString("F0") & "%"
     End Sub
 
