@@ -1100,7 +1100,14 @@ Public Class frmCompA
             Try
                 value = loadGrid(0, e.RowIndex).Value
             Catch
-                value = engineData.comp(myIndex).loadArray(e.RowIndex)
+                Select Case engineData.loadType
+                    Case LOAD_TYPE_TPS
+                        value = EcuUnitsToPercent(engineData.comp(myIndex).loadArray(e.RowIndex))
+                    Case LOAD_TYPE_MAP
+                        value = EcuUnitsToPressure(engineData.comp(myIndex).loadArray(e.RowIndex))
+                    Case LOAD_TYPE_MAF
+                        value = EcuUnitsToGramsPerRev(engineData.comp(myIndex).loadArray(e.RowIndex))
+                End Select
             End Try
 
             For row = selectedRowMin To selectedRowMax
@@ -1133,7 +1140,7 @@ Public Class frmCompA
             Try
                 value = tempGrid(e.ColumnIndex, 0).Value
             Catch
-                value = engineData.comp(myIndex).tempArray(e.ColumnIndex)
+                value = EcuUnitsToTemperature(engineData.comp(myIndex).tempArray(e.ColumnIndex))
             End Try
 
             For col = selectedColMin To selectedColMax
@@ -1386,7 +1393,7 @@ Public Class frmCompA
         Select Case engineData.loadType
 
             Case LOAD_TYPE_MAP
-                loadValue = realTimeData.map.cal
+                loadValue = PressureToEcuUnits(realTimeData.map.cal)
             Case LOAD_TYPE_TPS
                 loadValue = realTimeData.tps.cal * 10
         End Select
@@ -1436,7 +1443,7 @@ Public Class frmCompA
 
         Dim myColor As Color
         If backGroundFlag Then
-            myColor = Color.Aquamarine
+            myColor = Me.myColor
         Else
             myColor = Color.Red
         End If

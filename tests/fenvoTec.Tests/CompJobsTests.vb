@@ -65,17 +65,21 @@ Public Class CompJobsTests
                     Field(Of CheckBox)(f, "compEnable").Checked = True
                     TypeCell(Field(Of MyOtherDataGridView)(f, "grid"), 2, 1, "5.5")
                     TypeCell(Field(Of MyOtherDataGridView)(f, "loadGrid"), 0, 1, "65")
+                    ' Text that is no number keeps the stored top breakpoint.
+                    TypeCell(Field(Of MyOtherDataGridView)(f, "loadGrid"), 0, 0, "abc")
                     TypeCell(Field(Of MyOtherDataGridView)(f, "tempGrid"), 3, 0, "90")
                 End Sub,
                 Sub()
                     engineData.ignitionCompAirEnable = 0
                     engineData.comp(0).array(1, 2) = 0
                     engineData.comp(0).loadArray(1) = 0
+                    engineData.comp(0).loadArray(0) = 0
                     engineData.comp(0).tempArray(3) = 0
                 End Sub)
             Assert.Equal(1, Ui(Function() engineData.ignitionCompAirEnable))
             Assert.Equal(AngleToEcuUnits(5.5), Ui(Function() engineData.comp(0).array(1, 2)))
             Assert.Equal(PercentToEcuUnits(65), Ui(Function() engineData.comp(0).loadArray(1)))
+            Assert.Equal(saved.loadArray(0), Ui(Function() engineData.comp(0).loadArray(0)))
             Assert.Equal(TemperatureToEcuUnits(90), Ui(Function() engineData.comp(0).tempArray(3)))
             Assert.Equal("5.5", Ui(Function() Field(Of MyOtherDataGridView)(f, "grid")(2, 1).Value))
             Ui(Sub() main.menuCIcomp.PerformClick())
