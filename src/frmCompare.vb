@@ -201,7 +201,7 @@ Public Class frmCompare
 
         If file1Len = file2Len Then
 
-            For i = 0 To file1Len - 1
+            For i = 0 To Math.Min(file1Len - 1, UBound(key))
 
                 ' Only equal-length files reach here, so both arrays are valid up to file1Len - 1.
                 If file1Data(i) <> file2Data(i) Then
@@ -218,6 +218,7 @@ Public Class frmCompare
         End If
 
         If sameFilesFlag Then
+            checkKeys()
             Label1.Text = "Files are the same!"
         Else
             checkKeys()
@@ -312,6 +313,8 @@ Public Class frmCompare
         ' Lists each offset that matched no area and reveals TextBox3 on the first one. The
         ' unidentified count then takes the next free grid slot after the last area.
         unknownDifferenceCount = 0
+        TextBox3.Clear()
+        TextBox3.Visible = False
         For i = 0 To UBound(index)
             If index(i) > 0 Then
                 If unknownDifferenceCount = 0 Then
@@ -331,6 +334,11 @@ Public Class frmCompare
             dataGrid(xOffset + 2, yOffset).Value = "Not Identified"
             dataGrid(xOffset + 2, yOffset).Style.BackColor = Color.Yellow
             dataGrid(xOffset + 2, yOffset).Style.ForeColor = Color.Black
+        Else
+            dataGrid(xOffset, yOffset).Value = Nothing
+            dataGrid(xOffset + 2, yOffset).Value = Nothing
+            dataGrid(xOffset + 2, yOffset).Style.BackColor = Color.Blue
+            dataGrid(xOffset + 2, yOffset).Style.ForeColor = Color.White
         End If
     End Sub
     ''' <summary>

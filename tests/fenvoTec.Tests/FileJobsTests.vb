@@ -174,6 +174,22 @@ Public Class FileJobsTests
             Assert.Equal("Files are different! ", Ui(Function() Forms.frmCompare.Label1.Text))
             Assert.Contains("Differences found but not identified!", Ui(Function() Forms.frmCompare.TextBox3.Text))
             Assert.True(Ui(Function() Forms.frmCompare.Controls.OfType(Of statusGrid)().Single().Top > Forms.frmCompare.TextBox2.Bottom))
+            ' A file compared with itself then clears the last counts and list.
+            NextFileDialog(first)
+            Ui(Sub() Forms.frmCompare.Button3.PerformClick())
+            Ui(Sub() Forms.frmCompare.Button1.PerformClick())
+            Assert.Equal("Files are the same!", Ui(Function() Forms.frmCompare.Label1.Text))
+            Assert.False(Ui(Function() Forms.frmCompare.TextBox3.Visible))
+            Assert.DoesNotContain(Color.Yellow, Ui(Function() Forms.frmCompare.Controls.OfType(Of statusGrid)().Single().Rows.Cast(Of DataGridViewRow).SelectMany(Function(r) r.Cells.Cast(Of DataGridViewCell).Select(Function(c) c.Style.BackColor)).ToList()))
+            ' Equal-length files longer than the area table, differing past its end, compare without a fault.
+            Dim big As String = Path.Combine(Folder, "big.ped"), big2 As String = Path.Combine(Folder, "big2.ped")
+            File.WriteAllBytes(big, New Byte(16010) {})
+            File.WriteAllBytes(big2, Enumerable.Range(0, 16011).Select(Function(i) CByte(If(i = 16005, 1, 0))).ToArray())
+            NextFileDialog(big)
+            Ui(Sub() Forms.frmCompare.Button2.PerformClick())
+            NextFileDialog(big2)
+            Ui(Sub() Forms.frmCompare.Button3.PerformClick())
+            Ui(Sub() Forms.frmCompare.Button1.PerformClick())
         Finally
             Ui(Sub() Forms.frmCompare.Close())
             PutBack(saved)
