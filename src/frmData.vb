@@ -557,6 +557,12 @@ Public Class frmData
         Debug.Print("Unknown Case drawInputs")
     End Select
 
+    gbYellow.Dispose()
+    gbRed.Dispose()
+    gbGreen.Dispose()
+    gb.Dispose()
+    gbb.Dispose()
+
 
   End Sub
 
