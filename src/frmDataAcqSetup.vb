@@ -248,9 +248,8 @@ Public Class frmDataAcqSetup
         pcDirList.Size = New Point(myFrame(1).Width - myButton(0).Width - 30, 300)
 
 
-        ' statusFrame is placed at the end of this method, so this reads the Left it had before
-        ' the call.
-        myFrame(2).Location = New Point(statusFrame.Left, fileNameLabel(0).Bottom + 10)
+        ' This uses the same Left that statusFrame is given at the end of this method.
+        myFrame(2).Location = New Point(myFrame(1).Right + 10, fileNameLabel(0).Bottom + 10)
         myFrame(2).Width = 130
         myFrame(2).Height = 130
 
@@ -942,7 +941,7 @@ Public Class frmDataAcqSetup
 
             'now sort
             myIndex = 0
-            For i = fileIndexSelected To fileIndexNum
+            For i = fileIndexSelected To fileIndexNum - 1
                 startPageSortTemp(myIndex) = startPageSort(i)
                 endPageSortTemp(myIndex) = endPageSort(i)
                 fileIndexTemp(myIndex) = fileIndexSort(i)
@@ -1274,7 +1273,7 @@ Public Class frmDataAcqSetup
                     If startPageNumber >= DATA_ACQ_MAX_PAGE Then
                         wrappedPage = startPageNumber - DATA_ACQ_MAX_PAGE
 
-                        fileLengthFlag = ReadDataAcqPage(startPageNumber, LowByteUI(pageCount))
+                        fileLengthFlag = ReadDataAcqPage(wrappedPage, LowByteUI(pageCount))
                     Else
                         fileLengthFlag = ReadDataAcqPage(startPageNumber, LowByteUI(pageCount))
                     End If
@@ -1424,6 +1423,7 @@ Public Class frmDataAcqSetup
  
 
         br = New BinaryReader(File.Open(fileName, FileMode.Open))
+        Try
 
         'decode file
 
@@ -1470,7 +1470,7 @@ Public Class frmDataAcqSetup
         Next
 
         '   5)      Decode
-        myError = decodeHeader()
+        If myError = TRUE Then myError = decodeHeader()
 
         ' rec 2)
 
@@ -1496,7 +1496,9 @@ Public Class frmDataAcqSetup
             MsgBox("invalid Header")
         End If
 
-        br.Close()
+        Finally
+            br.Close()
+        End Try
 
 
         readPlotDataFromBinaryFile = myError

@@ -521,6 +521,32 @@ Public Class DisplayJobsTests
         End Try
     End Sub
 
+    ''' <summary>A saved log whose version byte is not this program's is refused when viewed: a message and no plot.</summary>
+    <Fact>
+    Public Sub PcFileOfAnotherVersionIsRefused()
+        Dim logs As String = Ui(Function() dataDirectory)
+        Try
+            Dim log As frmDataAcqSetup = RecordRun(1)
+            Ui(Sub() ButtonOf(log, "View Last").PerformClick())
+            Ui(Sub() Forms.frmPlot.Close())
+            Dim saved As String = Directory.GetFiles(Folder, "*.peLog").Single()
+            Dim bytes As Byte() = File.ReadAllBytes(saved)
+            bytes(32) = 2                                      ' major version
+            File.WriteAllBytes(saved, bytes)
+            Messages.Clear()
+            OnDialog = Sub(f) ButtonOf(f, "OK").PerformClick()  ' the "invalid Header" box
+            Ui(Sub()
+                   PcList(log).Items(0).Selected = True
+                   ButtonOf(log, "View").PerformClick()
+               End Sub)
+            Assert.Equal({"Invalid peLog File: version"}, Messages.ToArray())
+            Assert.False(Ui(Function() Forms.frmPlot.Visible))
+        Finally
+            OnDialog = Nothing
+            CleanLog(logs)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub StartConditionIsSentToTheUnit()
         Dim log As frmDataAcqSetup = Ui(Function() Forms.frmDataAcqSetup)
