@@ -245,19 +245,17 @@ Public Class frmDigitalInput
         Dim mask As Byte
 
         For num = 0 To UBound(frmGlobal.engineData.digitalInputType)
-            ' Types above 200 are fixed by the port and offer only one entry. An unknown value is
-            ' reported and reset to OFF in engineData only; nothing is written to the controller
-            ' here.
-            If frmGlobal.engineData.digitalInputType(num) > 200 Then 'This range is reserved for unassignable ports
-                Select Case frmGlobal.engineData.digitalInputType(num)
-                    Case frmGlobal.DIGITAL_INPUT_TYPE_NOT_USABLE
-                        Frame(num).Enabled = False
-                        Combo(num).Items.Clear()
-                        Combo(num).Items.Add("Not Available")
-                    Case Else
-                        MsgBox("Unknown digital Input " & frmGlobal.engineData.digitalInputType(num))
-                        frmGlobal.engineData.digitalInputType(num) = frmGlobal.DIGITAL_INPUT_TYPE_OFF
-                End Select
+            ' Type 200 is fixed by the port and offers only one entry. An unknown value above it is
+            ' reported and reset to OFF in engineData only, so the switch offers the normal list;
+            ' nothing is written to the controller here.
+            If frmGlobal.engineData.digitalInputType(num) > 200 Then
+                MsgBox("Unknown digital Input " & frmGlobal.engineData.digitalInputType(num))
+                frmGlobal.engineData.digitalInputType(num) = frmGlobal.DIGITAL_INPUT_TYPE_OFF
+            End If
+            If frmGlobal.engineData.digitalInputType(num) >= 200 Then 'This range is reserved for unassignable ports
+                Frame(num).Enabled = False
+                Combo(num).Items.Clear()
+                Combo(num).Items.Add("Not Available")
                 Combo(num).SelectedIndex = 0
             Else
                 Frame(num).Enabled = True

@@ -324,6 +324,20 @@ Public Class CompJobsTests
             End Sub)
     End Sub
 
+    ''' <summary>A switch whose port is reserved (type 200) shows "Not Available".</summary>
+    <Fact>
+    Public Sub SwitchInputsShowAReservedPortAsNotAvailable()
+        Dim f As frmDigitalInput = Ui(Function() Forms.frmDigitalInput)
+        WithDigitalBlock(f,
+            Sub()
+                Ui(Sub()
+                       engineData.digitalInputType(0) = 200
+                       main.MenuDigitalInputs.PerformClick()
+                   End Sub)
+                Assert.Equal("Not Available", Ui(Function() Field(Of MyComboBox())(f, "Combo")(0).Text))
+            End Sub)
+    End Sub
+
     <Fact>
     Public Sub OnOffOutputControlReadBack()
         Dim f As frmOutput = Ui(Function() Forms.frmOutput)
