@@ -604,7 +604,7 @@ Public Class frmDisplay
                 numCols = 1
             Case 17
                 numRows = 4
-                numCols = 1
+                numCols = 2
             Case 18
                 numRows = 4
                 numCols = 3
@@ -613,7 +613,7 @@ Public Class frmDisplay
                 numCols = 1
             Case 20
                 numRows = 5
-                numCols = 1
+                numCols = 2
             Case 21
                 numRows = 6
                 numCols = 1
@@ -688,7 +688,14 @@ Public Class frmDisplay
 
         ' The lamps are painted straight onto the form in Paint, so anything that changes them
         ' needs a Refresh.
-        If myDisplayIncludeDigital(myIndex) = False Then Exit Sub
+        If myDisplayIncludeDigital(myIndex) = False Then
+            brushYellow.Dispose()
+            brushRed.Dispose()
+            brushGreen.Dispose()
+            penArrow.Dispose()
+            brushGray.Dispose()
+            Exit Sub
+        End If
 
         stringSize = e.MeasureString(myLabel(0).Text, myLabel(0).Font)
         ' The lamp diameter is the label text height / 1.4, centred vertically on the label. For
@@ -754,6 +761,11 @@ Public Class frmDisplay
             Case Else
                 Debug.Print("Unknown Case drawInputs")
         End Select
+        brushYellow.Dispose()
+        brushRed.Dispose()
+        brushGreen.Dispose()
+        penArrow.Dispose()
+        brushGray.Dispose()
 
     End Sub
     Private Sub frmDisplay_Paint(sender As Object, e As PaintEventArgs) Handles Me.Paint
