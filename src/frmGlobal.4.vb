@@ -647,35 +647,35 @@ Partial Module frmGlobal
         saveWindow(frmDigitalInputModifyWindowNumber).top = 130
         saveWindow(frmDigitalInputModifyWindowNumber).left = 130
         saveWindow(frmDigitalInputModifyWindowNumber).height = 200
-        saveWindow(frmDigitalInputModifyWindowNumber).left = 200
+        saveWindow(frmDigitalInputModifyWindowNumber).width = 200
 
 
         'scca window
         saveWindow(frmSccaWindowNumber).top = ETC_COMMAND_ERASE_BOOT_SECTOR
         saveWindow(frmSccaWindowNumber).left = ETC_COMMAND_ERASE_BOOT_SECTOR
         saveWindow(frmSccaWindowNumber).height = 300
-        saveWindow(frmSccaWindowNumber).left = 300
+        saveWindow(frmSccaWindowNumber).width = 300
 
 
         'oil injection window
         saveWindow(frmOilInjectionWindowNumber).top = ETC_COMMAND_ERASE_BOOT_SECTOR
         saveWindow(frmOilInjectionWindowNumber).left = ETC_COMMAND_ERASE_BOOT_SECTOR
         saveWindow(frmOilInjectionWindowNumber).height = 300
-        saveWindow(frmOilInjectionWindowNumber).left = 300
+        saveWindow(frmOilInjectionWindowNumber).width = 300
 
 
         'speedo window
         saveWindow(frmSpeedoWindowNumber).top = ETC_COMMAND_ERASE_BOOT_SECTOR
         saveWindow(frmSpeedoWindowNumber).left = ETC_COMMAND_ERASE_BOOT_SECTOR
         saveWindow(frmSpeedoWindowNumber).height = 300
-        saveWindow(frmSpeedoWindowNumber).left = 300
+        saveWindow(frmSpeedoWindowNumber).width = 300
 
 
         'vvc window
         saveWindow(frmVvcWindowNumber).top = ETC_COMMAND_ERASE_BOOT_SECTOR
         saveWindow(frmVvcWindowNumber).left = ETC_COMMAND_ERASE_BOOT_SECTOR
         saveWindow(frmVvcWindowNumber).height = 300
-        saveWindow(frmVvcWindowNumber).left = 300
+        saveWindow(frmVvcWindowNumber).width = 300
 
         ' close all the windows.
         For counter = 0 To frmPinoutWindowNumber
