@@ -5,7 +5,7 @@ Public Class frmGradient
     Const TRACER_AFR = 1
     Const TRACER_DRIVE_2_TUNE = 2
     ''' <summary>
-    ''' data is indexed (kept column, file row), and name holds the kept header texts in the same
+    ''' data is indexed (kept column, accepted row), and name holds the kept header texts in the same
     ''' order. points is the last index of accepted rows, or -1 when none.
     ''' </summary>
     Structure rawDataType
@@ -388,6 +388,7 @@ Public Class frmGradient
                 yPix = (ClientSize.Height - 20) / 4
                 xPix = 35
                 For i As Integer = 0 To 3
+                    myBrush.Dispose()
                     myBrush = New System.Drawing.Drawing2D.LinearGradientBrush(
                         New Point(10, 10), New Point(10, 10 + yPix), myGradientColor(i).rgb, myGradientColor(i + 1).rgb)
                     e.Graphics.FillRectangle(myBrush, 10, yPix * i + 10, xPix, yPix)
@@ -399,6 +400,8 @@ Public Class frmGradient
                 myStringSize = e.Graphics.MeasureString(temp, Me.Font)
                 e.Graphics.DrawString(temp, Me.Font, System.Drawing.Brushes.Black, (xPix + myStringSize.Width / 2), yPix * 4 - 1)
             End If
+            myBrush.Dispose()
+            myPen.Dispose()
         End If
 
     End Sub
@@ -507,9 +510,9 @@ Public Class frmGradient
                     Try
                         ' A field that does not convert with CSng (current culture) is stored as 0
                         ' rather than failing the file.
-                        rawData.data(col, row) = CSng(myString1(rollOver(col)))
+                        rawData.data(col, rawData.points + 1) = CSng(myString1(rollOver(col)))
                     Catch
-                        rawData.data(col, row) = 0
+                        rawData.data(col, rawData.points + 1) = 0
                     End Try
 
                 Next col
@@ -523,7 +526,7 @@ Public Class frmGradient
             End If
         Next row
         Me.Cursor = Cursors.Default
-        If nameCount = 0 Then
+        If nameCount < 0 Then
             MsgBox("File: " + FileName + " Contains no usable data!", MsgBoxStyle.OkOnly Or MsgBoxStyle.Information, msgBoxTitle)
         End If
         Return myReturn
@@ -542,6 +545,7 @@ Public Class frmGradient
         Else
             c = myGradient.tracerColor
         End If
+        cl.Dispose()
         If c <> myGradient.tracerColor Then
             myGradient.tracerColor = c
             colorButton.BackColor = c
@@ -559,6 +563,7 @@ Public Class frmGradient
         Dim kpaFlag As Boolean
         Dim nameString As String
         rpmColumn = -1
+        mapKpaColumn = -1
         tpsColumn = -1
         lambdaColumn = -1
         loadColumn = -1
@@ -620,20 +625,19 @@ Public Class frmGradient
                 MsgBox(nameString)
             End If
             rtrnFlag = False
-            ' A required column must sit at index 1 or later; index 0 fails this test just like
-            ' -1. mapKpaColumn starts at 0, so with no MAP column found it always fails here.
-            If rpmColumn > 0 And lambdaColumn > 0 And lambdaStfColumn > 0 And lambdaDesColumn > 0 Then
+            ' A required column is found when its index is 0 or later; -1 means it is missing.
+            If rpmColumn >= 0 And lambdaColumn >= 0 And lambdaStfColumn >= 0 And lambdaDesColumn >= 0 Then
                 Select Case engineData.loadType
                     Case LOAD_TYPE_TPS
-                        If tpsColumn > 0 Then
+                        If tpsColumn >= 0 Then
                             rtrnFlag = True
                         End If
                     Case LOAD_TYPE_MAP
-                        If mapKpaColumn > 0 Then
+                        If mapKpaColumn >= 0 Then
                             rtrnFlag = True
                         End If
                     Case LOAD_TYPE_MAF
-                        If loadColumn > 0 Then
+                        If loadColumn >= 0 Then
                             rtrnFlag = True
                         End If
                 End Select
@@ -646,8 +650,7 @@ Public Class frmGradient
                 Dim lambda() As Single
                 Dim lambdaDes() As Single
                 Dim lambdaStf() As Single
-                ' Rows 0 to points are read, but data is indexed by file row. A skipped row keeps
-                ' zeros from the ReDim and does not advance points.
+                ' Rows 0 to points are read, and data holds only accepted rows, in file order.
                 maxRow = rawData.points
                 ReDim rpm(maxRow)
                 ReDim load(maxRow)
