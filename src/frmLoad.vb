@@ -349,9 +349,8 @@ Public Class frmLoad
             msgAnswer = frmMain.myMsgBox("All tuning data will be erased! Be sure to save your tuning file to the PC before continuing." & vbCrLf & "Proceed with Update?", myMsgBoxType.YesNo, False)
 
 
-            dataChangedFlag = False
-
             If msgAnswer = myMsgBoxAnswer.Yes Then
+                dataChangedFlag = False
                 'hide buttons
                 Call hideButtons()
 

@@ -320,6 +320,31 @@ Public Class DiagJobsTests
         End Try
     End Sub
 
+    ''' <summary>Answering No to "Proceed with Update?" keeps unsaved changes marked, so a save is still offered later.</summary>
+    <Fact>
+    Public Sub UpdateFirmwareAnsweredNoKeepsTheChangesUnsaved()
+        Dim peb As String = IO.Path.Combine(temp, "update.peb")
+        IO.File.WriteAllBytes(peb, FirmwareImage())
+        Dim before As String = Ui(Function() firmwareUpdateFileName)
+        Dim changed As Boolean = Ui(Function() dataChangedFlag)
+        Try
+            Ui(Sub() dataChangedFlag = True)
+            Answers.Enqueue("No")
+            WithDialog(Of frmLoad)(Sub() main.UpdateFirmware.PerformClick(),
+                                   Sub(d) Ui(Sub()
+                                                 d.FileTextBox.Text = peb
+                                                 d.Button1.PerformClick()
+                                             End Sub))
+            Assert.StartsWith("All tuning data will be erased!", Messages.Single())
+            Assert.True(Ui(Function() dataChangedFlag))
+        Finally
+            Ui(Sub()
+                   firmwareUpdateFileName = before
+                   dataChangedFlag = changed
+               End Sub)
+        End Try
+    End Sub
+
     ''' <summary>Help > ECU Diagnostics/Reset: presses one button, returns the line it shows.</summary>
     Private Function ResetButton(pick As Func(Of frmReset, Button), ParamArray answers() As String) As String
         Dim shown As String = ""
