@@ -451,6 +451,8 @@ End Sub
                     UpdateStatusBar()
                     result = myMsgBox("Data Error!", myMsgBoxType.Critical, False)
                 End If
+            ElseIf Not returnOk Then
+                result = myMsgBox("Data Error!", myMsgBoxType.Critical, False)
             End If
 
             ' The remembered save name changes only after a successful read.
