@@ -174,7 +174,11 @@ Partial Public Class frmMain
                 Try
                     ' Divide is applied as multiplication by the reciprocal, so text "4" gives
                     ' multiply 0.25.
-                    multiply = 1.0 / multiply
+                    If multiply = 0 Then
+                        multiply = 1
+                    Else
+                        multiply = 1.0 / multiply
+                    End If
                 Catch
                     multiply = 1
                 End Try

@@ -215,6 +215,22 @@ Public Class GridJobsTests
                         End Sub)
     End Sub
 
+    ''' <summary>Dividing by 0 in the toolbar box leaves the selected cells, and what the unit has, as they were.</summary>
+    <Fact>
+    Public Sub ToolbarDivideByZeroLeavesTheSelectionUnchanged()
+        KeepingTheTable(Sub()
+                            Dim g As frmGrid = OpenGrid()
+                            Dim start As Integer() = {Raw(18, 20), Raw(19, 20)}
+                            Ui(Sub()
+                                   SelectCells(g, 18, 20, 19, 20)
+                                   TypeInto(main.ToolStripMultDivideText.TextBox, "0")
+                                   main.ToolStripDivideButton.PerformClick()
+                               End Sub)
+                            QuickFind()
+                            Assert.Equal(start, {Raw(18, 20), Raw(19, 20)})
+                        End Sub)
+    End Sub
+
     <Fact>
     Public Sub InterpolateAndWeightedAverageSmoothTheSelection()
         KeepingTheTable(Sub()
