@@ -380,7 +380,7 @@ Partial Public Class frmMain
 
         Try
 
-            Using writer As BinaryWriter = New BinaryWriter(PathDest.OpenWrite())
+            Using writer As BinaryWriter = New BinaryWriter(PathDest.Open(If(appendFlag, FileMode.OpenOrCreate, FileMode.Create), FileAccess.Write, FileShare.None))
 
                 If appendFlag = True Then
                     ' With appendFlag the whole record, header included, starts at the old end of
