@@ -260,11 +260,15 @@ Partial Public Class frmMain
         formRectangle.Height = Me.Height
         formRectangle.X = Me.Top
         formRectangle.Y = Me.Left
+        If bmpScreen IsNot Nothing Then
+            bmpScreen.Dispose()
+        End If
         bmpScreen = New Bitmap(formRectangle.Width, formRectangle.Height, Imaging.PixelFormat.Format32bppArgb)
         Dim g As Graphics = Graphics.FromImage(bmpScreen)
         ' Copies screen pixels, not the form's own drawing, so anything covering the window is
         ' captured too.
         g.CopyFromScreen(formRectangle.Top, formRectangle.Left, 0, 0, formRectangle.Size, CopyPixelOperation.SourceCopy)
+        g.Dispose()
         My.Computer.Clipboard.SetImage(bmpScreen)
         myMsgBox("Display copied to the clipboard.", myMsgBoxType.Ok, False)
     End Sub
