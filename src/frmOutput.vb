@@ -315,7 +315,7 @@ Public Class frmOutput
 
             Dim textBoxNumber As Integer
             Dim singleValue As Single
-            Dim myValue As UShort
+            Dim myValue As Integer
 
             textBoxNumber = CInt(applyButton.Tag)
             singleValue = Convert.ToSingle(TextBox1(textBoxNumber).SingleValue)
@@ -325,9 +325,9 @@ Public Class frmOutput
             Select Case frmGlobal.engineData.digitalOutputType(textBoxNumber \ 2)
 
                 Case frmGlobal.DIGITAL_OUTPUT_TYPE_MAP
-                    ' CUShort rounds to the nearest integer, with halves going to the even number,
-                    ' and raises OverflowException outside 0 to 65535.
-                    myValue = CUShort(frmGlobal.PressureToEcuUnits(singleValue))
+                    ' CInt rounds to the nearest integer, with halves going to the even number,
+                    ' and keeps the sign of negative values.
+                    myValue = CInt(frmGlobal.PressureToEcuUnits(singleValue))
 
                 Case frmGlobal.DIGITAL_OUTPUT_TYPE_TPS
                     myValue = CUShort(frmGlobal.PercentToEcuUnits(singleValue))
@@ -339,10 +339,10 @@ Public Class frmOutput
                     myValue = frmGlobal.VoltsToEcuUnits(singleValue, 22)
 
                 Case frmGlobal.DIGITAL_OUTPUT_TYPE_AIR
-                    myValue = CUShort(frmGlobal.TemperatureToEcuUnits(singleValue))
+                    myValue = CInt(frmGlobal.TemperatureToEcuUnits(singleValue))
 
                 Case frmGlobal.DIGITAL_OUTPUT_TYPE_WATER
-                    myValue = CUShort(frmGlobal.TemperatureToEcuUnits(singleValue))
+                    myValue = CInt(frmGlobal.TemperatureToEcuUnits(singleValue))
 
                 Case Else
                     myValue = CUShort(singleValue)

@@ -361,6 +361,24 @@ Public Class CompJobsTests
             End Sub)
     End Sub
 
+    ''' <summary>A temperature threshold below zero is stored signed, sent to the unit and read back.</summary>
+    <Fact>
+    Public Sub OnOffOutputNegativeTemperatureReadBack()
+        Dim f As frmOutput = Ui(Function() Forms.frmOutput)
+        WithDigitalBlock(f,
+            Sub()
+                EditAndReadBack(main.menuOnOff, f,
+                    Sub()
+                        Field(Of MyComboBox)(f, "myCombo").SelectedIndex = DIGITAL_OUTPUT_TYPE_AIR
+                        TypeInto(Field(Of MyTextBox())(f, "TextBox1")(0), "-10")
+                    End Sub,
+                    Sub() engineData.digitalOutputValues(0) = 0)
+                Assert.InRange(TemperatureToEcuUnits(-10), Short.MinValue, -1S)
+                Assert.Equal(TemperatureToEcuUnits(-10), Ui(Function() engineData.digitalOutputValues(0)))
+                Assert.Equal("-10", Ui(Function() Field(Of MyTextBox())(f, "TextBox1")(0).Text))
+            End Sub)
+    End Sub
+
     <Fact>
     Public Sub UserInputsCutIgnitionReadBack()
         Dim f As frmAnalog1 = Ui(Function() Forms.frmAnalog1)
