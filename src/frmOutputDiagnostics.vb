@@ -751,6 +751,7 @@ Public Class frmOutputDiagnostics
         End If
         ' End of repeat mode control
 
+        eventType = CByte(EVENT_TYPE_FIRE_DIGITAL)                                         ' flag this type of event
         fireDigital(CInt(index), False)
 
         doSaveIndex = CInt(index)
@@ -1063,6 +1064,7 @@ Public Class frmOutputDiagnostics
         ' XOR toggles this coil's bit. Tag 2 gives mask 4, so 0 becomes 4, and a second click
         ' returns it to 0. The button text and colour follow on the next setEnable.
         frmGlobal.diagnosticDisableCoil = CByte(frmGlobal.diagnosticDisableCoil Xor myCoil)
+        frmGlobal.diagnosticFireCoil = CByte(0)                                     ' disable any coil firings.
         frmGlobal.diagnosticFireDigital = 0                                         ' make sure all the pulse types are disabled.
         frmEthernet.WriteDiagnosticOutputs()                                        ' get back with new changes.
     End Sub

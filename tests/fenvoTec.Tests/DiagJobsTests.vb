@@ -94,6 +94,24 @@ Public Class DiagJobsTests
         Assert.Empty(Messages)
     End Sub
 
+    ''' <summary>A coil Disable click with the engine running sends no coil firing left from an earlier Fire click.</summary>
+    <Fact>
+    Public Sub OutputDiagnosticsCoilDisableWhileRunningFiresNoCoil()
+        Dim f As frmOutputDiagnostics = Ui(Function() Forms.frmOutputDiagnostics)
+        Ui(Sub() main.MenuOutputDiagnostics.PerformClick())
+        Try
+            Ui(Sub() main.MenuStopEngine.PerformClick())
+            Assert.True(WaitFor(Function() f.coilButton(1).Enabled))
+            Ui(Sub() f.coilButton(1).PerformClick())
+            Assert.True(WaitFor(Function() f.disableCoilButton(0).Enabled, 15))
+            Ui(Sub() f.disableCoilButton(0).PerformClick())
+            Assert.Equal(0, Ui(Function() CInt(diagnosticFireCoil)))
+            Ui(Sub() f.disableCoilButton(0).PerformClick()) ' the coil fires again
+        Finally
+            Ui(Sub() f.Close())
+        End Try
+    End Sub
+
     <Fact>
     Public Sub InputDiagnosticsShowsTheUnitsInputs()
         Ui(Sub() main.MenuInputDiagnostics.PerformClick())
