@@ -1004,6 +1004,7 @@ Public Class frmPlot
         Dim myGridPen As New Pen(myAxis.grid.foreColor, myAxis.grid.thickness)
         Dim selectBrush As New SolidBrush(myAxis.lines(0).foreColor)
 
+        Try
         If setupFlag = True Then Exit Sub
 
         If okToDrawAxisFlag = False Then Exit Sub
@@ -1045,6 +1046,7 @@ Public Class frmPlot
                 If .lines(index).defined = False Then Continue For
                 If .lines(index).enable = False Then Continue For
 
+                myDataPen.Dispose()
                 myDataPen = New Pen(.lines(index).foreColor, .lines(index).thickness)
                 With .lines(index)
                     For i As Integer = myAxis.indexMin To myAxis.indexMax - 1
@@ -1067,6 +1069,7 @@ Public Class frmPlot
                 If .lines(i).defined = False Then Continue For
                 If .lines(i).enable = False Then Continue For
 
+                myDataPen.Dispose()
                 myDataPen = New Pen(.lines(i).foreColor, .lines(i).thickness)
                 With myAxis.fullPlot
                     For n As Integer = 0 To UBound(.timeScreen) - 1
@@ -1087,6 +1090,12 @@ Public Class frmPlot
             End With
 
         End With
+        Finally
+            myPen.Dispose()
+            myDataPen.Dispose()
+            myGridPen.Dispose()
+            selectBrush.Dispose()
+        End Try
     End Sub
     Private Sub DrawCursor(ByVal e As Graphics)
         'draws the cursor
@@ -1096,6 +1105,7 @@ Public Class frmPlot
         Dim sizef As SizeF
         Dim myString As String
 
+        Try
         If okToDrawAxisFlag = False Then Exit Sub
 
         With myAxis
@@ -1159,6 +1169,7 @@ Public Class frmPlot
                         Dim cbrush As New SolidBrush(cursorLabel(i).BackColor)
                         e.FillRectangle(cbrush, cursorLabel(i).Left, cursorLabel(i).Top, cursorLabel(i).Width, cursorLabel(i).Height)
                         e.DrawString(cursorLabel(i).Text, cursorLabel(i).Font, Brushes.Black, cursorLabel(i).Left + xoffset, cursorLabel(i).Top)
+                        cbrush.Dispose()
                     End If
                 Next
             End If
@@ -1168,6 +1179,10 @@ Public Class frmPlot
             Call updateValues()
 
         End With ' myAxis
+        Finally
+            myPen1.Dispose()
+            myPen2.Dispose()
+        End Try
     End Sub
 
 #End Region
