@@ -228,6 +228,7 @@ Public Class frmRealTimePlot
             e.Graphics.DrawLine(myPen, 200, Me.ClientRectangle.Top, 200, .windowTop(NUM_PLOTS - 1) + .windowHeight(NUM_PLOTS - 1))
 
         End With
+        myPen.Dispose()
 
     End Sub
 
@@ -758,6 +759,14 @@ Public Class frmRealTimePlot
                         .yRaw(index, i) = realTimeData.water.cal
                     Case RTP_INDEX_BATTERY
                         .yRaw(index, i) = realTimeData.battery.cal
+                    Case RTP_INDEX_OIL_TEMP
+                        .yRaw(index, i) = realTimeData.oilTemperature.cal
+                    Case RTP_INDEX_OIL_PRESSURE
+                        .yRaw(index, i) = realTimeData.oilPressure.cal
+                    Case RTP_INDEX_FUEL_PRESSURE
+                        .yRaw(index, i) = realTimeData.fuelPressure.cal
+                    Case RTP_INDEX_LAMBDA
+                        .yRaw(index, i) = realTimeData.lambda.cal
                     ' Channel indexes with no case here record 0 rather than a reading.
                     Case Else
                         .yRaw(index, i) = 0
@@ -800,6 +809,14 @@ Public Class frmRealTimePlot
                     value = realTimeData.water.cal
                 Case RTP_INDEX_BATTERY
                     value = realTimeData.battery.cal
+                Case RTP_INDEX_OIL_TEMP
+                    value = realTimeData.oilTemperature.cal
+                Case RTP_INDEX_OIL_PRESSURE
+                    value = realTimeData.oilPressure.cal
+                Case RTP_INDEX_FUEL_PRESSURE
+                    value = realTimeData.fuelPressure.cal
+                Case RTP_INDEX_LAMBDA
+                    value = realTimeData.lambda.cal
                 Case Else
                     value = 0
             End Select

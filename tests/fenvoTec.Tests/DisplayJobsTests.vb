@@ -168,6 +168,7 @@ Public Class DisplayJobsTests
             Ui(Sub() main.MenuRealTimePlot.PerformClick())
             Dim panel As Panel = plot.LeftPanel
             Dim start As Button = Ui(Function() ButtonOf(panel, "Start"))
+            Dim channel3 As ComboBox = Ui(Function() All(Of ComboBox)(panel)(2))
             Dim channel4 As ComboBox = Ui(Function() All(Of ComboBox)(panel)(3))
             Dim max1 As TextBox = Ui(Function() All(Of TextBox)(panel)(0))
             Dim oldMax As String = Ui(Function() max1.Text)
@@ -175,6 +176,7 @@ Public Class DisplayJobsTests
             Dim ranges As List(Of Rectangle) = Ui(Function() All(Of RadioButton)(plot).Select(Function(r) r.Bounds).ToList())
             Assert.True(ranges(0).Right <= ranges(1).Left And ranges(2).Right <= ranges(3).Left)
             Ui(Sub()
+                   channel3.SelectedIndex = 11                 ' lambda
                    channel4.SelectedIndex = 4                  ' ignition angle
                    start.PerformClick()
                End Sub)
@@ -185,6 +187,7 @@ Public Class DisplayJobsTests
             Dim seconds As Single = Ui(Function() CSng(interval().Text.Substring(15)))
             Assert.InRange(seconds, 0.7F, 1.3F)
             Assert.True(WaitFor(Function() All(Of Label)(panel).Any(Function(l) l.Text = realTimeData.ignition.cal.ToString(realTimeData.ignition.format) & " " & realTimeData.ignition.unit)))
+            Assert.True(WaitFor(Function() realTimeData.lambda.cal <> 0 AndAlso All(Of Label)(panel).Any(Function(l) l.Text = realTimeData.lambda.cal.ToString(realTimeData.lambda.format) & " " & realTimeData.lambda.unit)))
 
             Ui(Sub()
                    max1.Text = "6000"
@@ -202,6 +205,7 @@ Public Class DisplayJobsTests
             Ui(Sub()
                    max1.Text = oldMax
                    Raise(plot, "maxTextLostFocus", max1, EventArgs.Empty)
+                   channel3.SelectedIndex = 0
                    channel4.SelectedIndex = 0
                    All(Of RadioButton)(plot).First(Function(r) r.Text = "15").PerformClick()
                End Sub)
