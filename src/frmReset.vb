@@ -130,21 +130,25 @@ Public Class frmReset
         cancelFlag = False
 
         frmMain.Cursor = Cursors.WaitCursor
+        Button3.Enabled = False
 
         ' This constructor overwrites any earlier dump file of the same name.
         Using sw As New System.IO.StreamWriter(mFilename)
 
             ' File layout is the directory rows, then a blank line, then one line per page.
             err = ReadDataAcqDirectory()
+            errFlag = Not err
             ' Directory values go out 16 per line. A trailing remainder of fewer than 16 entries
             ' is not written, and a directory shorter than 16 writes nothing.
-            For i = 0 To UBound(dataAcquisitionDirectory) - 15 Step 16
-                s = ""
-                For j = i To i + 15
-                    s &= pad(dataAcquisitionDirectory(j).ToString("F0"), 6)
+            If err Then
+                For i = 0 To UBound(dataAcquisitionDirectory) - 15 Step 16
+                    s = ""
+                    For j = i To i + 15
+                        s &= pad(dataAcquisitionDirectory(j).ToString("F0"), 6)
+                    Next
+                    sw.WriteLine(s)
                 Next
-                sw.WriteLine(s)
-            Next
+            End If
 
             Dim startPage As UInt16 = 0
             ' &H7FFF = 32767, so pages 0 to 32767 are read, 32768 in all.
@@ -212,6 +216,7 @@ Public Class frmReset
             sw.Close()
         End Using
         frmMain.Cursor = Cursors.Default
+        Button3.Enabled = True
         If errFlag Then
             msgLog = "Data Acquisition Dump - Error!" + vbCrLf + "File: " + mFilename
             dumpLabel.Text = msgLog
@@ -283,8 +288,10 @@ Public Class frmReset
             ans = frmMain.myMsgBox("Are you sure you want to format? All data will be erased.", myMsgBoxType.YesNo, False)
             If ans = myMsgBoxAnswer.Yes Then
                 err = DataAcqBulkErase()
+                dumpLabel.Text = "Please Open the Data Acquisition Window and wait for format"
+            Else
+                dumpLabel.Text = "Command aborted!"
             End If
-            dumpLabel.Text = "Please Open the Data Acquisition Window and wait for format"
         Else
             frmMain.myMsgBox("ECU must be online!", myMsgBoxType.Ok, False)
         End If
