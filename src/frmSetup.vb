@@ -1269,7 +1269,7 @@ Public Class frmSetup
     ''' <summary>
     ''' Sets what the crank and cam frames show, from engineData. Later blocks override earlier
     ''' ones. The pulse-to-sync block decides syncToothText and syncToothLabel last. The final lines
-    ''' force TriggerPeakCheck visible and SyncPeakCheck hidden, whatever the branches chose.
+    ''' show TriggerPeakCheck only for trigger sensor type 0 and force SyncPeakCheck hidden.
     ''' </summary>
     Private Sub enablePeakAndPolarity()
 
@@ -1424,7 +1424,7 @@ Public Class frmSetup
         enableRandom2Sync()
 
         TriggerPeakCheck.Visible = False
-        TriggerPeakCheck.Visible = True
+        TriggerPeakCheck.Visible = (engineData.triggerSensorType = 0)
         SyncPeakCheck.Visible = False
 
     End Sub
@@ -1446,6 +1446,7 @@ Public Class frmSetup
         Else
             If engineData.random2SyncEnable > 0 Then
                 random2SyncCheckBox.Checked = False
+                engineData.random2SyncEnable = 0
                 WriteSetupBlock()
             End If
             random2SyncCheckBox.Visible = False
@@ -1487,6 +1488,8 @@ Public Class frmSetup
             myFont = New System.Drawing.Font(tabCntrl.Font, FontStyle.Regular)
             gfx.DrawString(text, myFont, Brushes.Black, tabPageArea, strFormat)
         End If
+        myFont.Dispose()
+        strFormat.Dispose()
 
     End Sub
 
