@@ -352,8 +352,11 @@ Public Class frmSetupUserData
             analogVoltLabel2(arrayIndex).Text = frmGlobal.realTimeData.userAnalog(arrayIndex).cal.ToString("F2")
             Select Case arrayIndex
                 ' Indexes 4 and 6 are inputs #5 and #7, the ones that can be thermistors. Their
-                ' calibrated-value label is not written here.
+                ' calibrated-value label is written only while thermistor inputs are disabled.
                 Case 4, 6
+                    If frmGlobal.engineData.userTempEnable = 0 Then
+                        analogCalLabel2(arrayIndex).Text = frmGlobal.realTimeData.userAnalog(arrayIndex).userValue.ToString("F2")
+                    End If
                 Case Else
                     analogCalLabel2(arrayIndex).Text = frmGlobal.realTimeData.userAnalog(arrayIndex).userValue.ToString("F2")
             End Select
