@@ -424,6 +424,8 @@ Public Sub SetupWindow()
 
             If (realTimeData.p2SystemStatus And 4) = 0 Then
                 grid(8, j).Value = "Invalid State"
+                grid(8, j).Style.BackColor = errorBackColor
+                grid(8, j).Style.ForeColor = errorForeColor
                 j += 1
                 i = 1
                 checkForNewRow(j)

@@ -250,6 +250,8 @@ Public Class frmStatus1
             End If
             If (realTimeData.p2SystemStatus And 4) = 0 Then
                 grid(1, rowNumber).Value = "Invalid State"
+                grid(1, rowNumber).Style.BackColor = errorBackColor
+                grid(1, rowNumber).Style.ForeColor = errorForeColor
                 rowNumber += 1
                 unique = 1
                 checkForNewRow(rowNumber)
