@@ -827,6 +827,7 @@ Public Class frmTriggerDiagnostics
         'disable the IG2 capture PW parameter.
 
         menuCapturePW.Checked = False
+        capturePulseWidth = 0
         fileExistsFlag = True
         openFileDialog1.InitialDirectory = frmGlobal.directoryForPeDiag
         openFileDialog1.Filter = "peDiag Files (*.peDiag)|*.peDiag|All Files (*.*)|*.*"
@@ -958,7 +959,7 @@ Public Class frmTriggerDiagnostics
                     streamWriter.WriteLine("Time (sec),Trigger (crank),Sync (cam),RPM")
                 End If
                 With graphData
-                    For i = 0 To UBound(.yRaw, 1) - 1
+                    For i = 0 To UBound(.yRaw, 1)
                         ' Seconds from the first sample: sample 500 at 0.1 per sample is 0.0500.
                         ' For an untimed trace this is the sample number divided by 1000.
                         timeSeconds = (i * deltaTime) / 1000.0!
@@ -998,8 +999,8 @@ Public Class frmTriggerDiagnostics
                 .indexMin = CInt((.cursorAIndex) + incr)
                 .indexMax = CInt((.cursorBIndex) - incr)
             Else
-                .indexMin = CInt((.cursorBIndex) + incr)
-                .indexMax = CInt((.cursorAIndex) - incr)
+                .indexMin = CInt((.cursorBIndex) - incr)
+                .indexMax = CInt((.cursorAIndex) + incr)
             End If
 
             'check and make sure we are not out of bounds
@@ -2271,8 +2272,21 @@ Public Class frmTriggerDiagnostics
         frmEthernet.StartDiagnostics(validRpmSampleRate, zeroRpmSampleRate, 3, capturePulseWidth <> 0)
         updateArmButton()
     End Sub
+    ''' <summary>
+    ''' An auto trigger clicked off again is disarmed: no capture is waiting and the unit stops sampling.
+    ''' </summary>
+    Private Sub disarmTrigger()
+        armedType = ARMED_TYPE_NONE
+        frmMain.Cursor = Cursors.Default
+        frmEthernet.StopDiagnostics()
+        updateArmButton()
+    End Sub
     Private Sub menuAutoTriggerError_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuAutoTriggerError.Click
         menuAutoTriggerError.Checked = Not menuAutoTriggerError.Checked
+        If Not menuAutoTriggerError.Checked Then
+            disarmTrigger()
+            Exit Sub
+        End If
         armedType = ARMED_TYPE_CRANK_ERROR
         frmMain.Cursor = Cursors.WaitCursor
         frmEthernet.StartDiagnostics(validRpmSampleRate, zeroRpmSampleRate, 2, capturePulseWidth <> 0)
@@ -2280,6 +2294,10 @@ Public Class frmTriggerDiagnostics
     End Sub
     Private Sub menuAutoTrigger_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles menuAutoTrigger.Click
         menuAutoTrigger.Checked = Not menuAutoTrigger.Checked
+        If Not menuAutoTrigger.Checked Then
+            disarmTrigger()
+            Exit Sub
+        End If
         armedType = ARMED_TYPE_RPM
         frmMain.Cursor = Cursors.WaitCursor
         frmEthernet.StartDiagnostics(validRpmSampleRate, zeroRpmSampleRate, 1, capturePulseWidth <> 0)

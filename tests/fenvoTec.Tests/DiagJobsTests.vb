@@ -146,6 +146,24 @@ Public Class DiagJobsTests
         Assert.Empty(Messages)
     End Sub
 
+    ''' <summary>A second click on an auto trigger menu item clears its check mark and disarms the trigger.</summary>
+    <Fact>
+    Public Sub CrankCamAutoTriggerClickedAgainDisarms()
+        Dim f As frmTriggerDiagnostics = Ui(Function() Forms.frmTriggerDiagnostics)
+        Ui(Sub() main.MenuTriggerDiagnostics.PerformClick())
+        Try
+            ' One call, so the main timer cannot fire the armed trigger between the clicks.
+            Dim seen As Object() = Ui(Function() {f.menuAutoTrigger, f.menuAutoTrigger, f.menuAutoTriggerError, f.menuAutoTriggerError}.SelectMany(
+                Function(item)
+                    item.PerformClick()
+                    Return New Object() {item.Checked, CInt(f.armedType)}
+                End Function).ToArray())
+            Assert.Equal(New Object() {True, 1, False, 0, True, 2, False, 0}, seen)
+        Finally
+            Ui(Sub() f.Close())
+        End Try
+    End Sub
+
     <Fact>
     Public Sub CrankCamCaptureIsSavedReadBackAndExtracted()
         Dim f As frmTriggerDiagnostics = Ui(Function() Forms.frmTriggerDiagnostics)
@@ -168,7 +186,7 @@ Public Class DiagJobsTests
             Assert.Equal({"Done!", "Data saved to: " & vbNewLine & "capture.peDiag", "Done!"}, Messages.ToArray())
             Dim first() As String = IO.File.ReadAllLines(IO.Path.Combine(temp, "first.csv"))
             Assert.Equal("Time (sec),Trigger (crank),Sync (cam),RPM", first(0))
-            Assert.Equal(Ui(Function() UBound(Graph().yRaw, 1)) + 1, first.Length)
+            Assert.Equal(Ui(Function() UBound(Graph().yRaw, 1)) + 2, first.Length)
             Assert.Equal(first, IO.File.ReadAllLines(IO.Path.Combine(temp, "read.csv")))
             Assert.Equal({80, 69, 3, 26}, IO.File.ReadAllBytes(peDiag).Take(4).Select(Function(b) CInt(b)))
         Finally
