@@ -78,7 +78,7 @@ Public Class frmUser
                 windowWithFocus = 67
         End Select
         Me.Text = "U" & (myIndex + 1) & " - Modify Ignition"
-        engineData.user(myIndex).type = USER_TYPE_MODIFY_IGNITION
+        If engineData.user(myIndex).type <> USER_TYPE_CUT_IGNITION_PERCENT Then engineData.user(myIndex).type = USER_TYPE_MODIFY_IGNITION
         Call frmMain.draw2Dgraph()
     End Sub
 

@@ -237,6 +237,11 @@ Public Class CompJobsTests
             Assert.Equal(8000, Ui(Function() engineData.user(0).channelArray(16)))
             Assert.Equal(AngleToEcuUnits(4.5), Ui(Function() engineData.user(0).typeArray(5)))
             Assert.Equal("8000", Ui(Function() Field(Of MyOtherDataGridView)(f, "channelGrid")(16, 0).Value))
+            ' The type chosen, Cut Ignition Percent, is kept when the window is activated again.
+            EditAndReadBack(main.menuUserComp1, f,
+                Sub() Field(Of MyComboBox)(f, "typeCombo").SelectedIndex = USER_TYPE_CUT_IGNITION_PERCENT,
+                Sub() engineData.user(0).type = 0)
+            Assert.Equal(CInt(USER_TYPE_CUT_IGNITION_PERCENT), Ui(Function() CInt(engineData.user(0).type)))
         Finally
             Ui(Sub()
                    engineData.user(0) = saved
