@@ -531,27 +531,27 @@ Partial Module frmGlobal
             .iacLoadType = CByte(IAC_LOAD_TYPE_TPS)
             .iacTempType = CByte(IAC_TEMP_TYPE_WATER)
             .iacRangeExtender = CByte(IAC_RANGE_ENTENDER_OFF)
-            .iacDesiredPositionManual = frmSliderWindowNumber
+            .iacDesiredPositionManual = 75
             .iacPowerLevelType = CByte(IAC_POWER_LEVEL_ON)
             .iacStepRateType = CByte(IAC_STEP_RATE_100)
             ' CByte throws if the converted time ever exceeds 255 units.
             .iacControlTime = CByte(TimeToEcuUnits(0.1))
             For dIndex = 0 To UBound(.iacLoadArray, 1)
-                .iacLoadArray(dIndex) = PercentToEcuUnits(frmUavWindowNumber - 20 * dIndex)
+                .iacLoadArray(dIndex) = PercentToEcuUnits(80 - 20 * dIndex)
             Next
 
             For rowIndex = 0 To UBound(.iacTempArray, 1)
                 ' 8 temperature breakpoints: 20, 40 ... 160. The target rpm, position and error
                 ' arrays in this loop share this index.
                 .iacTempArray(rowIndex) = TemperatureToEcuUnits(20 + 20 * rowIndex)
-                ' Target rpm falls by frmPlotWindowNumber per breakpoint, starting from 1200 at
+                ' Target rpm falls by 50 per breakpoint, starting from 1200 at
                 ' the first one.
-                .iacTargetRpmArray(rowIndex) = CShort(1200 - frmPlotWindowNumber * rowIndex)
-                ' CByte throws OverflowException outside 0..255, so frmPwm3WindowNumber + 70 must
+                .iacTargetRpmArray(rowIndex) = CShort(1200 - 50 * rowIndex)
+                ' CByte throws OverflowException outside 0..255, so 40 + 70 must
                 ' stay within a byte.
-                .iacStartPositionArray(rowIndex) = CByte(frmPwm3WindowNumber + rowIndex * 10)
-                .iacTargetPositionArray(rowIndex) = CByte(frmPlotWindowNumber + rowIndex * 12)
-                .iacIgnTargetErrorArray(rowIndex) = CShort(-175 + rowIndex * frmPlotWindowNumber)
+                .iacStartPositionArray(rowIndex) = CByte(40 + rowIndex * 10)
+                .iacTargetPositionArray(rowIndex) = CByte(50 + rowIndex * 12)
+                .iacIgnTargetErrorArray(rowIndex) = CShort(-175 + rowIndex * 50)
                 .iacFuelPositionArray(rowIndex) = CShort(0 + rowIndex * 10)
                 .iacFuelCompArray(rowIndex) = PercentToEcuUnits(100)
                 .iacMinPositionArray(rowIndex) = CByte(0 + rowIndex * 10)
@@ -578,7 +578,7 @@ Partial Module frmGlobal
             Next
 
             For rowIndex = 0 To UBound(.iacRpmBump, 1)
-                .iacRpmBump(rowIndex) = ETC_COMMAND_ERASE_BOOT_SECTOR
+                .iacRpmBump(rowIndex) = 100
             Next
             .iacType = CByte(IAC_TYPE_NOT_USED)
             .iacRpmFilterType = 0
@@ -594,10 +594,10 @@ Partial Module frmGlobal
             .iacIdleRpm0 = 1000
             .iacIdleRpm1 = 850
             .iacTpsPercent = PercentToEcuUnits(20)
-            .iacRpmDeadBand = ETC_COMMAND_ERASE_BOOT_SECTOR
+            .iacRpmDeadBand = 100
             .iacDesiredPositionMin = 0
-            .iacDesiredPositionMax = ETC_COMMAND_ERASE_BOOT_SECTOR
-            .iacDesiredPositionStart = frmPlotWindowNumber
+            .iacDesiredPositionMax = 100
+            .iacDesiredPositionStart = 50
             .iacDesiredPositionPark = 10
             .iacEnable = 0
             .iacDisableChannel = 0
@@ -911,14 +911,14 @@ Partial Module frmGlobal
                     ReDim .tempArray(7)
 
                     For iTemp = 0 To UBound(.tempArray, 1)
-                        ' Temperature breakpoints start at -40 and rise by frmPwm3WindowNumber per
+                        ' Temperature breakpoints start at -40 and rise by 40 per
                         ' column.
-                        .tempArray(iTemp) = TemperatureToEcuUnits(-40 + iTemp * frmPwm3WindowNumber)
+                        .tempArray(iTemp) = TemperatureToEcuUnits(-40 + iTemp * 40)
                     Next
 
                     'Init load
                     For iTemp = 0 To UBound(.loadArray, 1)
-                        .loadArray(iTemp) = PercentToEcuUnits(frmUavWindowNumber - 20 * iTemp)
+                        .loadArray(iTemp) = PercentToEcuUnits(80 - 20 * iTemp)
                     Next
                     'init the compensation corrections
                     For iTemp = 0 To UBound(.array, 1)
@@ -996,7 +996,7 @@ Partial Module frmGlobal
                     Next
                     For iTemp = 0 To UBound(.tpsArray, 1)
                         ' The 4 TPS breakpoints fall 25 percent per step.
-                        .tpsArray(iTemp) = PercentToEcuUnits(ETC_COMMAND_ERASE_BOOT_SECTOR - iTemp * 25)
+                        .tpsArray(iTemp) = PercentToEcuUnits(100 - iTemp * 25)
                     Next
                 End With
             Next
@@ -1053,15 +1053,15 @@ Partial Module frmGlobal
 
             ResetSystemColors()
             myMacAddressNoDashes = ""
-            hardwareId = CByte(255)
+            hardwareId = CByte(HARDWARE_ID_OFFLINE)
             setupLables()
             resetPlotColors()
         End With
 
         With dataAcqData
-            ' Allocates frmFuelAngleWindowNumber header entries, indexed from 0.
-            ReDim .header(frmFuelAngleWindowNumber - 1)
-            .nMax = ETC_COMMAND_ERASE_BOOT_SECTOR
+            ' Allocates 48 header entries, indexed from 0.
+            ReDim .header(47)
+            .nMax = 100
             ReDim .time(.nMax)
             ReDim .y(32)
             ' Every channel's text starts as its own index. Channels not renamed below (6, 12 to
@@ -1069,14 +1069,14 @@ Partial Module frmGlobal
             For rowIndex = 0 To UBound(.y, 1)
                 .y(rowIndex).text = CStr(rowIndex)
             Next
-            ' This loop uses the same constant as .nMax, so every element of .time gets a value.
+            ' This loop runs to 100, as .nMax does, so every element of .time gets a value.
             ' At 1/50 per step, index 50 is 1.0 and each sample is 0.02 apart.
-            For rowIndex = 0 To ETC_COMMAND_ERASE_BOOT_SECTOR
+            For rowIndex = 0 To 100
                 .time(rowIndex) = CSng((rowIndex) / 50)
             Next
 
             For rowIndex = 0 To UBound(.y, 1)
-                ReDim .y(rowIndex).data(ETC_COMMAND_ERASE_FLASH - 1)
+                ReDim .y(rowIndex).data(100)
             Next
             For rowIndex = 0 To UBound(.y, 1)
                 ReDim .y(rowIndex).data(1)

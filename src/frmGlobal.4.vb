@@ -248,8 +248,8 @@ Partial Module frmGlobal
         ' area, which leaves out the taskbar.
         top = Screen.PrimaryScreen.Bounds.Top + 20
         left = Screen.PrimaryScreen.Bounds.Left + 20
-        width = Screen.PrimaryScreen.WorkingArea.Width - frmPwm3WindowNumber
-        height = Screen.PrimaryScreen.WorkingArea.Height - frmPwm3WindowNumber
+        width = Screen.PrimaryScreen.WorkingArea.Width - 40
+        height = Screen.PrimaryScreen.WorkingArea.Height - 40
         ' This is half of what is left after 350 pixels. CInt rounds halves to even, so a height
         ' of 1000 gives 325.
         Dim height2 As Integer = CInt((height - 350) / 2)
@@ -263,7 +263,7 @@ Partial Module frmGlobal
         saveWindow(3).top = 0
         saveWindow(3).left = 0
         saveWindow(3).width = width - 500
-        saveWindow(3).height = ETC_COMMAND_STATUS
+        saveWindow(3).height = 105
 
         saveWindow(frmDisplay0WindowNumber).top = 0
         saveWindow(frmDisplay0WindowNumber).left = 0
@@ -296,7 +296,7 @@ Partial Module frmGlobal
         saveWindow(frm3dGraphWindowNumber).height = 400
 
         'fuel angle window
-        saveWindow(frmFuelAngleWindowNumber).top = ETC_COMMAND_ERASE_BOOT_SECTOR
+        saveWindow(frmFuelAngleWindowNumber).top = 100
         saveWindow(frmFuelAngleWindowNumber).left = 10
         saveWindow(frmFuelAngleWindowNumber).width = 800
         saveWindow(frmFuelAngleWindowNumber).height = 150
@@ -447,13 +447,13 @@ Partial Module frmGlobal
         saveWindow(frmBrowserWireDiagramWindowNumber).width = 600
         saveWindow(frmBrowserWireDiagramWindowNumber).height = 600
 
-        saveWindow(32).top = ETC_COMMAND_ERASE_BOOT_SECTOR
-        saveWindow(32).left = ETC_COMMAND_ERASE_BOOT_SECTOR
+        saveWindow(32).top = 100
+        saveWindow(32).left = 100
         saveWindow(32).width = 800
         saveWindow(32).height = 425
 
-        saveWindow(33).top = frmPlotWindowNumber
-        saveWindow(33).left = frmPlotWindowNumber
+        saveWindow(33).top = 50
+        saveWindow(33).left = 50
         saveWindow(33).width = 1000
         saveWindow(33).height = frmKnockwindowNumber
 
@@ -464,14 +464,14 @@ Partial Module frmGlobal
         saveWindow(frmDataAcquisitionSetupWindowNumber).height = 600
 
         ' PEAK&HOLD
-        saveWindow(frmPeakAndHoldWindowNumber).top = ETC_COMMAND_ERASE_BOOT_SECTOR
-        saveWindow(frmPeakAndHoldWindowNumber).left = ETC_COMMAND_ERASE_BOOT_SECTOR
+        saveWindow(frmPeakAndHoldWindowNumber).top = 100
+        saveWindow(frmPeakAndHoldWindowNumber).left = 100
         saveWindow(frmPeakAndHoldWindowNumber).width = 900
         saveWindow(frmPeakAndHoldWindowNumber).height = 400
 
         ' BASIC  
-        saveWindow(frmBasicWindowNumber).top = ETC_COMMAND_ERASE_BOOT_SECTOR
-        saveWindow(frmBasicWindowNumber).left = ETC_COMMAND_ERASE_BOOT_SECTOR
+        saveWindow(frmBasicWindowNumber).top = 100
+        saveWindow(frmBasicWindowNumber).left = 100
         saveWindow(frmBasicWindowNumber).width = 600
         saveWindow(frmBasicWindowNumber).height = 600
 
@@ -502,49 +502,49 @@ Partial Module frmGlobal
 
         ' PWM windows.
         For counter = frmPwm0WindowNumber To frmPwm7WindowNumber
-            saveWindow(counter).top = ETC_COMMAND_ERASE_BOOT_SECTOR + (counter - frmPwm0WindowNumber) * 10
-            saveWindow(counter).left = ETC_COMMAND_ERASE_BOOT_SECTOR + (counter - frmPwm0WindowNumber) * 10
+            saveWindow(counter).top = 100 + (counter - frmPwm0WindowNumber) * 10
+            saveWindow(counter).left = 100 + (counter - frmPwm0WindowNumber) * 10
             saveWindow(counter).width = 610
             saveWindow(counter).height = 395
         Next counter
 
         ' hbridge windows
         For counter = frmHbridge0WindowNumber To frmHbridge3WindowNumber
-            saveWindow(counter).top = ETC_COMMAND_ERASE_BOOT_SECTOR + (counter - frmHbridge0WindowNumber) * 10
-            saveWindow(counter).left = ETC_COMMAND_ERASE_BOOT_SECTOR + (counter - frmHbridge0WindowNumber) * 10
+            saveWindow(counter).top = 100 + (counter - frmHbridge0WindowNumber) * 10
+            saveWindow(counter).left = 100 + (counter - frmHbridge0WindowNumber) * 10
             saveWindow(counter).width = 610
             saveWindow(counter).height = 395
         Next counter
 
 
         ' comparator windows.
-        For counter = frmCompA0WindowNumber To 47
-            saveWindow(counter).top = ETC_COMMAND_ERASE_BOOT_SECTOR + (counter - frmCompA0WindowNumber) * 10
-            saveWindow(counter).left = ETC_COMMAND_ERASE_BOOT_SECTOR + (counter - frmCompA0WindowNumber) * 10
+        For counter = frmCompA0WindowNumber To frmCompA1WindowNumber
+            saveWindow(counter).top = 100 + (counter - frmCompA0WindowNumber) * 10
+            saveWindow(counter).left = 100 + (counter - frmCompA0WindowNumber) * 10
             saveWindow(counter).width = 610
             saveWindow(counter).height = 395
         Next counter
 
         For counter = frmCompB0WindowNumber To frmCompB1WindowNumber
-            saveWindow(counter).top = ETC_COMMAND_ERASE_BOOT_SECTOR + (counter - frmCompB0WindowNumber) * 10
-            saveWindow(counter).left = ETC_COMMAND_ERASE_BOOT_SECTOR + (counter - frmCompB0WindowNumber) * 10
+            saveWindow(counter).top = 100 + (counter - frmCompB0WindowNumber) * 10
+            saveWindow(counter).left = 100 + (counter - frmCompB0WindowNumber) * 10
             saveWindow(counter).width = 610
             saveWindow(counter).height = 395
         Next counter
 
         ' User Windows
         For counter = frmUser0WindowNumber To frmUser7WindowNumber
-            saveWindow(counter).top = ETC_COMMAND_ERASE_BOOT_SECTOR + (counter - frmUser0WindowNumber) * 10
-            saveWindow(counter).left = ETC_COMMAND_ERASE_BOOT_SECTOR + (counter - frmUser0WindowNumber) * 10
+            saveWindow(counter).top = 100 + (counter - frmUser0WindowNumber) * 10
+            saveWindow(counter).left = 100 + (counter - frmUser0WindowNumber) * 10
             saveWindow(counter).width = 900
             saveWindow(counter).height = 400
         Next counter
 
         'notes window
-        saveWindow(frmNotesWindowNumber).top = ETC_COMMAND_ERASE_BOOT_SECTOR
+        saveWindow(frmNotesWindowNumber).top = 100
         saveWindow(frmNotesWindowNumber).left = 10
         saveWindow(frmNotesWindowNumber).width = 400
-        saveWindow(frmNotesWindowNumber).height = ETC_COMMAND_ERASE_BOOT_SECTOR
+        saveWindow(frmNotesWindowNumber).height = 100
 
         saveWindow(18).top = 10
         saveWindow(18).left = 10
@@ -570,8 +570,8 @@ Partial Module frmGlobal
         saveWindow(frmDataExpanderWindowNumber).height = 600
 
         'default ethernet Settings.
-        saveWindow(frmEthernetSetupWindowNumber).top = ETC_COMMAND_ERASE_BOOT_SECTOR
-        saveWindow(frmEthernetSetupWindowNumber).left = ETC_COMMAND_ERASE_BOOT_SECTOR
+        saveWindow(frmEthernetSetupWindowNumber).top = 100
+        saveWindow(frmEthernetSetupWindowNumber).left = 100
         saveWindow(frmEthernetSetupWindowNumber).width = 300
         saveWindow(frmEthernetSetupWindowNumber).height = 300
 
@@ -588,13 +588,13 @@ Partial Module frmGlobal
         saveWindow(frmPinoutWindowNumber).height = 500
 
         'comp map window
-        saveWindow(frmCompMapWindowNumber).top = ETC_COMMAND_ERASE_BOOT_SECTOR
-        saveWindow(frmCompMapWindowNumber).left = ETC_COMMAND_ERASE_BOOT_SECTOR
+        saveWindow(frmCompMapWindowNumber).top = 100
+        saveWindow(frmCompMapWindowNumber).left = 100
         saveWindow(frmCompMapWindowNumber).width = 800
         saveWindow(frmCompMapWindowNumber).height = 350
 
-        saveWindow(12).top = ETC_COMMAND_ERASE_BOOT_SECTOR
-        saveWindow(12).left = ETC_COMMAND_ERASE_BOOT_SECTOR
+        saveWindow(12).top = 100
+        saveWindow(12).left = 100
         saveWindow(12).width = 800
         saveWindow(12).height = 350
 
@@ -616,24 +616,24 @@ Partial Module frmGlobal
         saveWindow(frmSliderWindowNumber).width = 600
         saveWindow(frmSliderWindowNumber).height = 300
 
-        saveWindow(15).top = ETC_COMMAND_ERASE_BOOT_SECTOR
-        saveWindow(15).left = ETC_COMMAND_ERASE_BOOT_SECTOR
+        saveWindow(15).top = 100
+        saveWindow(15).left = 100
         saveWindow(15).width = 800
         saveWindow(15).height = 400
 
 
 
         'uavo standard
-        saveWindow(frmUavWindowNumber).top = ETC_COMMAND_ERASE_BOOT_SECTOR
-        saveWindow(frmUavWindowNumber).left = ETC_COMMAND_ERASE_BOOT_SECTOR
+        saveWindow(frmUavWindowNumber).top = 100
+        saveWindow(frmUavWindowNumber).left = 100
 
         ' Speelimit
-        saveWindow(frmSpeedLimitWindowNumber).top = ETC_COMMAND_ERASE_BOOT_SECTOR
-        saveWindow(frmSpeedLimitWindowNumber).left = ETC_COMMAND_ERASE_BOOT_SECTOR
+        saveWindow(frmSpeedLimitWindowNumber).top = 100
+        saveWindow(frmSpeedLimitWindowNumber).left = 100
 
         'charge time
-        saveWindow(frmChargeTimeWindowNumber).top = ETC_COMMAND_ERASE_BOOT_SECTOR
-        saveWindow(frmChargeTimeWindowNumber).left = ETC_COMMAND_ERASE_BOOT_SECTOR
+        saveWindow(frmChargeTimeWindowNumber).top = 100
+        saveWindow(frmChargeTimeWindowNumber).left = 100
 
         ' Anti-Lag Control
         saveWindow(frmAntiLagControlWindowNumber).top = 130
@@ -651,29 +651,29 @@ Partial Module frmGlobal
 
 
         'scca window
-        saveWindow(frmSccaWindowNumber).top = ETC_COMMAND_ERASE_BOOT_SECTOR
-        saveWindow(frmSccaWindowNumber).left = ETC_COMMAND_ERASE_BOOT_SECTOR
+        saveWindow(frmSccaWindowNumber).top = 100
+        saveWindow(frmSccaWindowNumber).left = 100
         saveWindow(frmSccaWindowNumber).height = 300
         saveWindow(frmSccaWindowNumber).width = 300
 
 
         'oil injection window
-        saveWindow(frmOilInjectionWindowNumber).top = ETC_COMMAND_ERASE_BOOT_SECTOR
-        saveWindow(frmOilInjectionWindowNumber).left = ETC_COMMAND_ERASE_BOOT_SECTOR
+        saveWindow(frmOilInjectionWindowNumber).top = 100
+        saveWindow(frmOilInjectionWindowNumber).left = 100
         saveWindow(frmOilInjectionWindowNumber).height = 300
         saveWindow(frmOilInjectionWindowNumber).width = 300
 
 
         'speedo window
-        saveWindow(frmSpeedoWindowNumber).top = ETC_COMMAND_ERASE_BOOT_SECTOR
-        saveWindow(frmSpeedoWindowNumber).left = ETC_COMMAND_ERASE_BOOT_SECTOR
+        saveWindow(frmSpeedoWindowNumber).top = 100
+        saveWindow(frmSpeedoWindowNumber).left = 100
         saveWindow(frmSpeedoWindowNumber).height = 300
         saveWindow(frmSpeedoWindowNumber).width = 300
 
 
         'vvc window
-        saveWindow(frmVvcWindowNumber).top = ETC_COMMAND_ERASE_BOOT_SECTOR
-        saveWindow(frmVvcWindowNumber).left = ETC_COMMAND_ERASE_BOOT_SECTOR
+        saveWindow(frmVvcWindowNumber).top = 100
+        saveWindow(frmVvcWindowNumber).left = 100
         saveWindow(frmVvcWindowNumber).height = 300
         saveWindow(frmVvcWindowNumber).width = 300
 
@@ -897,11 +897,11 @@ Partial Module frmGlobal
         ' Each range n from 0 to 10 shares its factor with range n + 11. Any other range falls
         ' back to a factor of 1, so unknown ranges pass values through unscaled.
         Select Case range
-            Case 0, 11 : temp = ANALOG_CUT_4_BIT
-            Case 1, 12 : temp = ANALOG_CUT_3_BIT
-            Case 2, 13 : temp = ANALOG_CUT_2_BIT
-            Case 3, 14 : temp = ANALOG_CUT_1_BIT
-            Case 4, 15 : temp = REV_LIMIT_BOOST_BIT
+            Case 0, 11 : temp = 4096
+            Case 1, 12 : temp = 2048
+            Case 2, 13 : temp = 1024
+            Case 3, 14 : temp = 512
+            Case 4, 15 : temp = 256
             Case 5, 16 : temp = 128
             Case 6, 17 : temp = 64
             Case 7, 18 : temp = 32

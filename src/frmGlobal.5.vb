@@ -497,9 +497,8 @@ Partial Module frmGlobal
 
         If data < 0 Then
             ' A negative Short plus 65536 gives its two's-complement bit pattern as an unsigned
-            ' value, so -1 becomes 65535 and splits into bytes FF and FF. TPS_CAL_BIT is used here
-            ' only because it holds 65536.
-            data2 = CUShort(data + TPS_CAL_BIT)
+            ' value, so -1 becomes 65535 and splits into bytes FF and FF.
+            data2 = CUShort(data + 65536)
         Else
             data2 = CUShort((data And &HFFFF&))
         End If
@@ -510,7 +509,7 @@ Partial Module frmGlobal
         Dim data2 As UShort
 
         If data < 0 Then
-            data2 = CUShort(data + TPS_CAL_BIT)
+            data2 = CUShort(data + 65536)
         Else
             data2 = CUShort((data And &HFFFF&))
         End If
@@ -521,9 +520,8 @@ Partial Module frmGlobal
         LowByteUI = CByte(data And &HFF)
     End Function
     Public Function HighByteUI(ByVal data As UShort) As Byte
-        ' Integer division by 256 drops the low byte; REV_LIMIT_BOOST_BIT is used here only
-        ' because it holds 256. Example: &H1234 gives &H12.
-        HighByteUI = (CByte((data \ REV_LIMIT_BOOST_BIT)))
+        ' Integer division by 256 drops the low byte. Example: &H1234 gives &H12.
+        HighByteUI = (CByte((data \ 256)))
     End Function
     Public Function BitsToVolts(ByVal data As UShort) As Single
         ' The count is taken over 1024 and scaled to 5 V, so 512 gives 2.5.
@@ -674,7 +672,7 @@ Partial Module frmGlobal
         For i As Integer = 0 To UBound(dataArray)
             ' Any byte with value 44 becomes a space, so the result never holds that byte. Every
             ' byte of a multi-byte UTF-8 character is &H80 or above, so none of them is matched.
-            If dataArray(i) = frmPwm7WindowNumber Then
+            If dataArray(i) = 44 Then
                 dataArray(i) = CByte(Asc(" "))
             End If
         Next

@@ -73,7 +73,7 @@ Partial Module frmGlobal
                 If engineData.ignitionType = IGNITION_SYSTEM_TYPE_SEQUENTIAL Then
                     If engineData.numberOfCylindersType > CYLINDER_TYPE_4 Then
                         ' hardwareId 5 is accepted even when smartCoilEnable is 0.
-                        If engineData.smartCoilEnable > 0 Or hardwareId = 5 Then
+                        If engineData.smartCoilEnable > 0 Or hardwareId = HARDWARE_ID_SMART_COIL Then
                         Else
                             tempString &= "This configuration requires you to enable external coil drivers." & vbNewLine
                         End If

@@ -135,7 +135,7 @@ Private Sub CheckForCommandLineArgs()
     ' if uav is off, take uav window off the saveWindow list so that the menu isn't displayed
     If Not uavUserFlag Then
         ' Marks window 80 as not open in the saved list, so it is not reopened when UAV is off.
-        saveWindow(80).open = False
+        saveWindow(frmUavWindowNumber).open = False
     End If
 
     canBusCombo.Items.Clear()
