@@ -59,7 +59,7 @@ Public Class displayGrid : Inherits DataGridView
         Dim ForeColorBrush As SolidBrush = New SolidBrush(e.CellStyle.ForeColor)
         Dim Style As StringFormat = New StringFormat
 
-        Dim Penguin As Pen = New Pen(Color.Black, 4)
+        Dim borderPen As Pen = New Pen(Color.Black, 4)
         Try
             e.Handled = True
 
@@ -68,7 +68,7 @@ Public Class displayGrid : Inherits DataGridView
 
             ' DRAW BORDERS if not the last row cell 
             If (e.RowIndex <> RowCount - 1) Then
-                e.Graphics.DrawLine(Penguin, e.CellBounds.Left, e.CellBounds.Bottom - 1, e.CellBounds.Right, e.CellBounds.Bottom - 1)
+                e.Graphics.DrawLine(borderPen, e.CellBounds.Left, e.CellBounds.Bottom - 1, e.CellBounds.Right, e.CellBounds.Bottom - 1)
             End If
 
             'if odd cell number then draw right border
@@ -78,7 +78,7 @@ Public Class displayGrid : Inherits DataGridView
             Math.DivRem(e.ColumnIndex, 2, c)
             If ((c = 1) And (e.ColumnIndex <> ColumnCount - 1)) Then
                 ' The 4-pixel pen is centred two pixels inside the right edge.
-                e.Graphics.DrawLine(Penguin, e.CellBounds.Right - 2, e.CellBounds.Top - 1, e.CellBounds.Right - 2, e.CellBounds.Bottom - 1)
+                e.Graphics.DrawLine(borderPen, e.CellBounds.Right - 2, e.CellBounds.Top - 1, e.CellBounds.Right - 2, e.CellBounds.Bottom - 1)
             End If
 
             'Draw the value 
@@ -92,7 +92,7 @@ Public Class displayGrid : Inherits DataGridView
             BackColorBrush.Dispose()
             ForeColorBrush.Dispose()
             Style.Dispose()
-            Penguin.Dispose()
+            borderPen.Dispose()
         End Try
         ' Handled is set before any drawing and nothing here clears it, so the base painter does
         ' not run, even when drawing throws.

@@ -483,7 +483,7 @@ Public Class frmData
     Dim gb As Pen
     gb = New Pen(Color.Black)
     Dim gbb As New SolidBrush(Color.Gray)
-    Dim orect As SizeF
+    Dim textSize As SizeF
     Dim pointX As Single             ' x- coordinate for ellipses (in points)
     Dim bitValue As Byte
     Dim ioStatus As Byte
@@ -494,18 +494,18 @@ Public Class frmData
     overCurrentFlag1 = False    ' over current condition detected - not related to paint
 
     '   set text type and size
-    orect = g.MeasureString(Label1.Text, Label1.Font)       ' get font sizes for calculations
+    textSize = g.MeasureString(Label1.Text, Label1.Font)       ' get font sizes for calculations
     ' Lamp diameter is the text height divided by 1.4, for example 15 px text gives about 10.7 px,
     ' centred vertically on the label.
-    ellipseSizeF = orect.Height / 1.4                       ' size of ellipses to draw
-    pointSizeF = Label1.Top + (orect.Height - ellipseSizeF) / 2     ' y coordinate of ellipses
+    ellipseSizeF = textSize.Height / 1.4                       ' size of ellipses to draw
+    pointSizeF = Label1.Top + (textSize.Height - ellipseSizeF) / 2     ' y coordinate of ellipses
 
     rowIndex = 0
     ' One lamp each for bits 0 and 1 of inputStatus, green when set and grey when clear.
     For columnIndex = 0 To 1          ' input
       bitValue = 2 ^ columnIndex
       ' Lamps start 10 px right of the label text and step by lamp size plus 6 px.
-      pointX = Label1.Left + orect.Width + 10 + ((ellipseSizeF + 6) * rowIndex)
+      pointX = Label1.Left + textSize.Width + 10 + ((ellipseSizeF + 6) * rowIndex)
       If (bitValue And realTimeData.inputStatus) Then
         g.FillEllipse(gbGreen, pointX, pointSizeF, ellipseSizeF, ellipseSizeF)
         g.DrawEllipse(gb, pointX, pointSizeF, ellipseSizeF, ellipseSizeF)
@@ -521,11 +521,11 @@ Public Class frmData
 
     ' Coil Output
     '   set text type and size
-    orect = g.MeasureString(Label2.Text, Label2.Font)       ' get font sizes for calculations
-    ellipseSizeF = orect.Height / 1.4                       ' size of ellipses to draw
-    pointSizeF = Label2.Top + (orect.Height - ellipseSizeF) / 2     ' y coordinate of ellipses
+    textSize = g.MeasureString(Label2.Text, Label2.Font)       ' get font sizes for calculations
+    ellipseSizeF = textSize.Height / 1.4                       ' size of ellipses to draw
+    pointSizeF = Label2.Top + (textSize.Height - ellipseSizeF) / 2     ' y coordinate of ellipses
     rowIndex = 0
-    pointX = Label2.Left + orect.Width + 10 + ((ellipseSizeF + 6) * rowIndex)
+    pointX = Label2.Left + textSize.Width + 10 + ((ellipseSizeF + 6) * rowIndex)
     ' Output lamp: green when enabled and on, grey when enabled and off, yellow when output is
     ' disabled. Offline forces grey, overriding the other cases.
     If realTimeData.digitalOutputEnableFlag > 0 Then

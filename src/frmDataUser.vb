@@ -117,7 +117,7 @@ Public Class frmDataUser
 
   Public Sub DataGridMove()
     Dim countColumns As Integer
-    Dim websize As Integer
+    Dim columnWidth As Integer
 
     With Me.dataGrid
       ' size the data grid
@@ -137,11 +137,11 @@ Public Class frmDataUser
       End If
 
       ' size each column
-      websize = .Width \ countColumns
+      columnWidth = .Width \ countColumns
       ' This sizes the first countColumns columns by index, not by visibility, so it is correct
       ' only while the visible columns are the leading ones.
       For index = 0 To countColumns - 1
-        .Columns(index).Width = websize
+        .Columns(index).Width = columnWidth
       Next
     End With
 
@@ -195,7 +195,7 @@ Public Class frmDataUser
     Dim channelMask As Byte
 
     Dim countColumns As Integer
-    Dim websize As Integer
+    Dim columnWidth As Integer
 
     Dim tempString As String
 
@@ -267,9 +267,9 @@ Public Class frmDataUser
       If countColumns <> 0 Then
         ' Integer division drops the remainder. For example, a 403-pixel grid with 8 visible
         ' columns gives 50-pixel columns and 3 unused pixels.
-        websize = .Width \ countColumns
+        columnWidth = .Width \ countColumns
         For index = 0 To countColumns - 1
-          .Columns(index).Width = websize
+          .Columns(index).Width = columnWidth
         Next
       End If
 

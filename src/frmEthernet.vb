@@ -657,11 +657,11 @@ Module frmEthernet
         ' Requests one real-time packet and decodes it only if exactly 600 bytes arrive. A longer
         ' datagram still returns True but is not decoded, so realTimeData keeps its previous
         ' values. Timeouts and shorter replies return False.
-        Dim initialImportantStuff As Boolean
+        Dim successFlag As Boolean
         Dim rxBuffer(0) As Byte
         Dim receiveBytes() As Byte
         Dim txBuff(4) As Byte
-        initialImportantStuff = True
+        successFlag = True
 
         ' Byte counter sent in the request. It wraps from 255 to 0, and ReadTracerData reuses the
         ' current value without advancing it.
@@ -683,7 +683,7 @@ Module frmEthernet
                 sendingUdpClient.Send(txBuff, txBuff.Length)
             Catch ex As Exception
                 frmMain.myMsgBox("Connection Error! " & vbNewLine & vbNewLine & ex.Message, myMsgBoxType.Critical)
-                initialImportantStuff = False
+                successFlag = False
                 ecuOnline = False
 
             End Try
@@ -693,29 +693,29 @@ Module frmEthernet
             ' Then eventually we end up dumping the buffer if there are
             ' no more packets with the desired header
             ' Eventually there is a timeout that will get us out as well
-            If initialImportantStuff Then
+            If successFlag Then
                 Try
                     receiveBytes = receivingUdpClient.Receive(myIpEndPoint)
-                    initialImportantStuff = True
+                    successFlag = True
                 Catch ex As Exception
                     receiveBytes = rxBuffer
                     Debug.Print("Real Time: No Data  TimeOut " & ethernetTimeOutValue)
-                    initialImportantStuff = False
+                    successFlag = False
                 End Try
             Else
                 receiveBytes = rxBuffer
             End If
 
-            If initialImportantStuff = True Then
+            If successFlag = True Then
                 If receiveBytes.Length = 600 Then
                     Call decodeRealTime(receiveBytes)
                 Else
 
                     If receiveBytes.Length > 600 Then
                         Debug.Print("Try to recover")
-                        initialImportantStuff = True
+                        successFlag = True
                     Else
-                        initialImportantStuff = False
+                        successFlag = False
                     End If
 
 
@@ -723,11 +723,11 @@ Module frmEthernet
             End If
         End If
 
-        If Not initialImportantStuff Then
+        If Not successFlag Then
             Debug.Print("ReadRealTimeData Fail")
         End If
 
-        ReadRealTimeData = initialImportantStuff
+        ReadRealTimeData = successFlag
 
     End Function
 
@@ -737,7 +737,7 @@ Module frmEthernet
     ''' </summary>
     Public Function ReadRealTimeDataNew() As Boolean
 
-        Dim initialImportantStuff As Boolean
+        Dim successFlag As Boolean
         Dim rxBuffer(0) As Byte
         Dim receiveBytes() As Byte
         Dim txBuff(4) As Byte
@@ -746,7 +746,7 @@ Module frmEthernet
         Dim waitFlag As Boolean
 
 
-        initialImportantStuff = True
+        successFlag = True
         receiveBytes = rxBuffer
         cycleCount = 0
 
@@ -770,7 +770,7 @@ Module frmEthernet
                 sendingUdpClient.Send(txBuff, txBuff.Length)
             Catch ex As Exception
                 frmMain.myMsgBox("Connection Error! " & vbNewLine & vbNewLine & ex.Message, myMsgBoxType.Critical)
-                initialImportantStuff = False
+                successFlag = False
                 ecuOnline = False
 
             End Try
@@ -782,17 +782,17 @@ Module frmEthernet
             ' Eventually there is a timeout that will get us out as well
             waitFlag = False
             cycleCount = 0
-            If initialImportantStuff Then
+            If successFlag Then
                 ' The result is ignored. This only delays the first Receive until more than 10
                 ' bytes are queued or the wait runs out.
                 Call waitForEthernetData(500)   '5 second timeout
                 While (Not waitFlag)
                     Try
                         receiveBytes = receivingUdpClient.Receive(myIpEndPoint)
-                        initialImportantStuff = True
+                        successFlag = True
                         waitFlag = True
                     Catch ex As Exception
-                        initialImportantStuff = False
+                        successFlag = False
                     End Try
                     If Not waitFlag Then
                         Application.DoEvents()
@@ -805,7 +805,7 @@ Module frmEthernet
             End If
 
 
-            If initialImportantStuff Then
+            If successFlag Then
                 If receiveBytes.Length = 256 Then
                     Call decodeRealTime(receiveBytes)
 
@@ -813,21 +813,21 @@ Module frmEthernet
 
                     If receiveBytes.Length > 256 Then
                         Debug.Print("Try to recover")
-                        initialImportantStuff = True
+                        successFlag = True
                     Else
-                        initialImportantStuff = False
+                        successFlag = False
                     End If
 
                 End If
             End If
 
         End If
-        If Not initialImportantStuff Then
+        If Not successFlag Then
             Debug.Print("ReadRealTimeData Fail")
         End If
 
         waitingOnRealTimeDataFlag = False
-        ReadRealTimeDataNew = initialImportantStuff
+        ReadRealTimeDataNew = successFlag
 
     End Function
 
@@ -1133,11 +1133,11 @@ Module frmEthernet
     ''' </summary>
     Public Function ReadTracerData() As Boolean
 
-        Dim initialImportantStuff As Boolean
+        Dim successFlag As Boolean
         Dim rxBuffer(0) As Byte
         Dim receiveBytes() As Byte
         Dim txBuff(4) As Byte
-        initialImportantStuff = True
+        successFlag = True
 
         txBuff(0) = Asc("P")
         txBuff(1) = Asc("E")
@@ -1153,7 +1153,7 @@ Module frmEthernet
                 sendingUdpClient.Send(txBuff, txBuff.Length)
             Catch ex As Exception
                 frmMain.myMsgBox("Connection Error! " & vbNewLine & vbNewLine & ex.Message, myMsgBoxType.Critical)
-                initialImportantStuff = False
+                successFlag = False
                 ecuOnline = False
 
             End Try
@@ -1163,20 +1163,20 @@ Module frmEthernet
             ' Then eventually we end up dumping the buffer if there are
             ' no more packets with the desired header
             ' Eventually there is a timeout that will get us out as well
-            If initialImportantStuff Then
+            If successFlag Then
                 Try
                     receiveBytes = receivingUdpClient.Receive(myIpEndPoint)
-                    initialImportantStuff = True
+                    successFlag = True
                 Catch ex As Exception
                     receiveBytes = rxBuffer
                     Debug.Print("Tracer: No Data  TimeOut " & ethernetTimeOutValue)
-                    initialImportantStuff = False
+                    successFlag = False
                 End Try
             Else
                 receiveBytes = rxBuffer
             End If
 
-            If initialImportantStuff = True Then
+            If successFlag = True Then
                 If receiveBytes.Length = 12 Then
                     With realTimeData
                         .lookupLoad1 = receiveBytes(4)
@@ -1188,15 +1188,15 @@ Module frmEthernet
 
                     If receiveBytes.Length > 12 Then
                         Debug.Print("tracer data buffer too big")
-                        initialImportantStuff = True
+                        successFlag = True
                     Else
-                        initialImportantStuff = False
+                        successFlag = False
                     End If
 
                 End If
             End If
         End If
-        Return initialImportantStuff
+        Return successFlag
     End Function
 
     ''' <summary>
@@ -4168,13 +4168,13 @@ Module frmEthernet
     ''' </summary>
     Public Function ReadExtraData() As Boolean
 
-        Dim initialImportantStuff As Boolean
+        Dim successFlag As Boolean
         Dim rxBuffer(0) As Byte
         Dim receiveBytes() As Byte
         Dim txBuff(4) As Byte
         Dim i As Integer
         Dim j As Integer
-        initialImportantStuff = False
+        successFlag = False
 
         txBuff(0) = Asc("P")
         txBuff(1) = Asc("E")
@@ -4188,14 +4188,14 @@ Module frmEthernet
             '1st attempt
             Try
                 receiveBytes = receivingUdpClient.Receive(myIpEndPoint)
-                initialImportantStuff = True
+                successFlag = True
             Catch ex As Exception
                 receiveBytes = rxBuffer
-                initialImportantStuff = False
+                successFlag = False
             End Try
             i = 4
 
-            If initialImportantStuff Then
+            If successFlag Then
                 For j = 0 To 7
                     realTimeData.UIextraD(j) = CUShort(receiveBytes(i) * 256 + receiveBytes(i + 1))
                     i = i + 2
@@ -4208,7 +4208,7 @@ Module frmEthernet
             End If
         End If
 
-        ReadExtraData = initialImportantStuff
+        ReadExtraData = successFlag
 
     End Function
 

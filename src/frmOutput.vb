@@ -311,13 +311,13 @@ Public Class frmOutput
 
         If (setupFlag = False) Then
 
-            Dim applyButton As MyTextBox = CType(sender, MyTextBox)
+            Dim valueBox As MyTextBox = CType(sender, MyTextBox)
 
             Dim textBoxNumber As Integer
             Dim singleValue As Single
             Dim myValue As Integer
 
-            textBoxNumber = CInt(applyButton.Tag)
+            textBoxNumber = CInt(valueBox.Tag)
             singleValue = Convert.ToSingle(TextBox1(textBoxNumber).SingleValue)
 
             ' Integer division maps both boxes of a pair to their output. For example, 0 \ 2 and 1
@@ -369,11 +369,11 @@ Public Class frmOutput
 
         If (setupFlag = False) Then
 
-            Dim digitalStuff As MyComboBox = CType(sender, MyComboBox)
-            Dim comboNumber As Integer = CInt(digitalStuff.Tag)
+            Dim typeCombo As MyComboBox = CType(sender, MyComboBox)
+            Dim comboNumber As Integer = CInt(typeCombo.Tag)
 
-            If frmGlobal.engineData.digitalOutputType(comboNumber) <> digitalStuff.SelectedIndex Then
-                frmGlobal.engineData.digitalOutputType(comboNumber) = CByte(digitalStuff.SelectedIndex)
+            If frmGlobal.engineData.digitalOutputType(comboNumber) <> typeCombo.SelectedIndex Then
+                frmGlobal.engineData.digitalOutputType(comboNumber) = CByte(typeCombo.SelectedIndex)
                 ' The new type is written to the unit before the box limits and formats are
                 ' switched to it.
                 frmEthernet.WriteDigitalArrays()

@@ -169,7 +169,7 @@ Public Class frmStatus1
     '
     Public Sub UpdateValues()
         Dim timeUnits As String
-        Dim rowNumber, unique, column As Integer
+        Dim rowNumber, errorFound, column As Integer
         Dim runHH, runMM, runSS As Long
         Dim onHH, onMM, onSS As Long
         Dim powerOnCount, userHourHZCount As Long
@@ -235,7 +235,7 @@ Public Class frmStatus1
             '
             '
             rowNumber = 4
-            unique = 0
+            errorFound = 0
             grid(0, rowNumber).Value = "System Information"
             ' Status bit 0 clear means an invalid configuration and bit value 4 clear means an
             ' invalid state. Each error takes its own row, and "OK" appears only when neither is
@@ -245,7 +245,7 @@ Public Class frmStatus1
                 grid(1, rowNumber).Style.BackColor = errorBackColor
                 grid(1, rowNumber).Style.ForeColor = errorForeColor
                 rowNumber += 1
-                unique = 1
+                errorFound = 1
                 checkForNewRow(rowNumber)
             End If
             If (realTimeData.p2SystemStatus And 4) = 0 Then
@@ -253,10 +253,10 @@ Public Class frmStatus1
                 grid(1, rowNumber).Style.BackColor = errorBackColor
                 grid(1, rowNumber).Style.ForeColor = errorForeColor
                 rowNumber += 1
-                unique = 1
+                errorFound = 1
                 checkForNewRow(rowNumber)
             End If
-            If unique = 0 Then
+            If errorFound = 0 Then
                 grid(1, rowNumber).Value = "OK"
                 grid(1, rowNumber).Style.BackColor = gridBackColor
                 grid(1, rowNumber).Style.ForeColor = gridForeColor
