@@ -533,9 +533,9 @@ Public Class frmGradient
     End Function
 
     Private Sub colorButtonClick(sender As Object, e As EventArgs)
-        Dim cl As ColorChooser1
+        Dim cl As ColorDialog
         Dim c As Color
-        cl = New ColorChooser1
+        cl = New ColorDialog
         cl.Color = myGradient.tracerColor
 
         ' Cancelling keeps the current colour. The button is repainted only when the colour

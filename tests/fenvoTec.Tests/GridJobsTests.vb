@@ -353,7 +353,7 @@ Public Class GridJobsTests
                                              f.Controls.OfType(Of Button).First(Function(b) b.Text = "OK").PerformClick()
                                          End Sub)
                        Else
-                           ' ColorChooser1: the user clicks a colour swatch, then OK.
+                           ' The colour dialog: the user clicks a colour swatch, then OK.
                            Dim swatch As Control = All(Of Control)(f).First(Function(c) c.GetType.Name = "SmallColorControl" AndAlso SwatchColor(c).ToArgb <> original.ToArgb)
                            chosen = SwatchColor(swatch)
                            CallProtected(swatch, "OnClick", EventArgs.Empty)
