@@ -265,7 +265,6 @@ Public Class MyDataGridView
         Dim backGroundColorBrush As New SolidBrush(e.CellStyle.BackColor)
         Dim myGridColor As New SolidBrush(Me.GridColor)
         Dim myGridPen As New System.Drawing.Pen(myGridColor)
-        Dim myFrmBckColor As New System.Drawing.Pen(Color.Black, 4)
         Dim myFormat As New StringFormat
         Dim colString As String
         Dim myForeColor As New SolidBrush(Me.RowHeadersDefaultCellStyle.ForeColor)
@@ -315,7 +314,6 @@ Public Class MyDataGridView
         backGroundColorBrush.Dispose()
         myGridPen.Dispose()
         myGridColor.Dispose()
-        myFrmBckColor.Dispose()
         myFormat.Dispose()
         myForeColor.Dispose()
 

@@ -873,7 +873,6 @@ Partial Module frmGlobal
 
     Public Function EcuUnitsToUserAnalog(ByVal x As Short, ByVal range As Byte) As Single
         Dim temp As Single
-        Dim answer As Single
         Dim factor As Single
 
         factor = userAnalogFactor(range)
@@ -881,8 +880,7 @@ Partial Module frmGlobal
         ' In Visual Basic, "/" always divides as floating point, so fractions are kept: 321 at
         ' range 5 gives 2.5078125. There is no clamp here, so any Short converts back.
         temp = x / factor
-        answer = CSng(temp)
-        Return (answer)
+        Return temp
 
     End Function
 
@@ -913,7 +911,7 @@ Partial Module frmGlobal
         ' For ranges 5 to 10 and 16 to 21, this factor times userAnalogRange of the same range is
         ' always 16384, for example 128 × 128 or 4 × 4096. Full scale therefore lands exactly on
         ' the clamp in UserAnalogToEcuUnits, where the positive end is cut to 16383.
-        userAnalogFactor = CShort(temp)
+        userAnalogFactor = temp
 
     End Function
 

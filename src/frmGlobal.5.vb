@@ -82,7 +82,7 @@ Partial Module frmGlobal
 
         pressurePSI = pressure
         If (engineData.systemPressureType = 1) Then
-            ret = psi2kpa(CSng(pressurePSI))
+            ret = psi2kpa(pressurePSI)
         Else
             ret = pressure
         End If

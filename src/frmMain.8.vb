@@ -448,7 +448,7 @@ Partial Public Class frmMain
                     tempByte = 81                                      'write end of verstion 1/beginning of version 2  ...write "Q"
                     ' The marker bytes 81 through 88 go between the groups, and the reader checks
                     ' each one to confirm it is still aligned.
-                    writer.Write(CType(tempByte, Byte))
+                    writer.Write(tempByte)
 
                     writer.Write(.numberOfTachPulsesType)             'read number of sync pulses
                     writer.Write(.numberOfCylindersType)               'read number of cylinders. 1 - 8
@@ -499,7 +499,7 @@ Partial Public Class frmMain
 
                     'write R = 82...end of Version=2
                     tempByte = 82                                      'write end of verstion 2/beginning of version 3  ...write "R"
-                    writer.Write(CType(tempByte, Byte))
+                    writer.Write(tempByte)
 
                     'these are not used, but the saved values are just for compatibility...
                     writer.Write(.systemTempType)
@@ -539,7 +539,7 @@ Partial Public Class frmMain
 
                     'Version=3 write S = 83
                     tempByte = 83
-                    writer.Write(CType(tempByte, Byte))
+                    writer.Write(tempByte)
 
                     writer.Write(.startingIgnitionAngle)             'starting/cranking ignition advance,   32 +/- 999
                     writer.Write(.startingIgnitionRpm)               'upper RPM limit for starting/cranking ignition advance, 0 - 65535
@@ -557,7 +557,7 @@ Partial Public Class frmMain
 
                     'Version 4 write T = 84
                     tempByte = 84
-                    writer.Write(CType(tempByte, Byte))
+                    writer.Write(tempByte)
 
                     'Version 5 - user sensors
                     writer.Write(.user(0).enable) 'enable sensor 'write byte
@@ -589,7 +589,7 @@ Partial Public Class frmMain
 
                     'Version 6
                     tempByte = 85                                      'write end of version 3/beginning of version 4  ...write "U"
-                    writer.Write(CType(tempByte, Byte))
+                    writer.Write(tempByte)
 
                     For i = 0 To 1
                         With .comp(i)
@@ -610,7 +610,7 @@ Partial Public Class frmMain
                     'Version 6 finished (actually version 5.3, somethings were missed in react to react..)
                     'version 6 - changed so that data acq charge time was defined for each cycle for all cylider comb
                     tempByte = 86                                      'write end of verstion 5/beginning of version 6  ...write "V"
-                    writer.Write(CType(tempByte, Byte))
+                    writer.Write(tempByte)
 
                     writer.Write(.smartCoilEnable)
                     ' These repeat the starting values from the "S" block in reverse order. The
@@ -655,7 +655,7 @@ Partial Public Class frmMain
 
                     'Version 6.1...finished 1/14/09, added 1/28/09
                     tempByte = 87                                      'write end of version 6/beginning of version 6.1  ...write "W"
-                    writer.Write(CType(tempByte, Byte))
+                    writer.Write(tempByte)
 
                     'NOTE///   this string was written to the file on 1/19/2007 as a workaround since it was not saved to the eeprom,
                     '          but to the file it was saved to EEPROM on 01/28/09 ... So maybe we need to include the following check:
@@ -675,7 +675,7 @@ Partial Public Class frmMain
                     writer.Write(.fanOffTemp)
 
                     tempByte = 88                                      'write end of version 6.1/beginning of version 6.2  ...write "X"
-                    writer.Write(CType(tempByte, Byte))
+                    writer.Write(tempByte)
 
                     writer.Write(.rpmOnValue)
                     writer.Write(.rpmOffValue)

@@ -123,7 +123,7 @@ Public Class frmOutput
         myCombo.Width = CInt(frameWidth - 2 * HorizontalDistance)
         myCombo.Font = New System.Drawing.Font("Arial", frmGlobal.fontSize8, FontStyle.Regular)
         ' The Tag is the output index that SelectedIndexChanged uses into digitalOutputType.
-        myCombo.Tag = CInt(frameNumber)
+        myCombo.Tag = frameNumber
         myCombo.MyFormatFlag = TextFormatFlags.HorizontalCenter
         ' The item position is stored as the type code, so this array's order must match the
         ' DIGITAL_OUTPUT_TYPE_ constants.
@@ -156,8 +156,8 @@ Public Class frmOutput
             TextBox1(CurrentRow).myFormat = "F0"
             TextBox1(CurrentRow + 1).myFormat = "F0"
             ' The Tag indexes both TextBox1 and digitalOutputValues in TextBoxLostFocus.
-            TextBox1(CurrentRow).Tag = CInt(CurrentRow)
-            TextBox1(CurrentRow + 1).Tag = CInt(CurrentRow + 1)
+            TextBox1(CurrentRow).Tag = CurrentRow
+            TextBox1(CurrentRow + 1).Tag = CurrentRow + 1
             myFrame.Controls.Add(TextBox1(CurrentRow))
             myFrame.Controls.Add(TextBox1(CurrentRow + 1))
             myFrame.Controls.Add(Label1(CurrentRow))

@@ -137,7 +137,7 @@ Module EcuState
         Dim rowRaw(24) As Byte
         For r As Integer = 0 To 24
             If r > 2 And r < 17 Then adv = adv + 3.6F
-            rowRaw(r) = CByte(CUShort(60 + adv))
+            rowRaw(r) = CByte(60 + adv)
         Next
         p(0) = 0 : p(1) = 25 : p(2) = 0 : p(3) = 24
         For load As Integer = 0 To 25
