@@ -58,7 +58,7 @@ Module EcuEngine
         Return CInt(Math.Max(0, Math.Min(1023, value))) * 64
     End Function
 
-    ''' <summary>Real-time packet, 600 bytes (decodeRealTime E:877). Status bytes are healthy.</summary>
+    ''' <summary>Real-time packet, 600 bytes (decodeRealTime). Status bytes are healthy.</summary>
     Public Function RealTime(b3 As Byte) As Byte()
         Dim e As Eng = EngineAt(Clock())
         Dim r(599) As Byte

@@ -62,14 +62,14 @@ Module EcuStandIn
         If bootMode AndAlso Array.IndexOf(New Integer() {&H68, &H42, &H65, &H77, &H57, &H52}, cmd) < 0 Then Return Nothing
 
         Select Case cmd
-            Case &H68 ' 'h' hello, 16 bytes (E:1772, L:50)
+            Case &H68 ' 'h' hello, 16 bytes (frmEthernet.DecodeHello, frmLoad.FindEcu)
                 r = Rep(cmd, 0, 16)
                 r(4) = If(bootMode, Asc("B"), Asc("E"))
                 r(5) = Asc("1")
                 Array.Copy(unitIp.GetAddressBytes, 0, r, 6, 4)
                 Array.Copy(mac, 0, r, 10, 6)
                 Return r
-            Case &H11 ' version, 64 bytes (E:3875): P1 3.5.8 sub 0, P2 all 255 = single processor
+            Case &H11 ' version, 64 bytes (ReadVersion): P1 3.5.8 sub 0, P2 all 255 = single processor
                 r = Rep(cmd, b3, 64)
                 r(5) = 0
                 r(6) = 3 : r(7) = 5 : r(8) = 8
@@ -77,7 +77,7 @@ Module EcuStandIn
                 r(13) = 0
                 r(14) = 1 : r(15) = 0 : r(16) = 0
                 Return r
-            Case &H76 ' 'v' verify IP, 12 bytes (E:1859)
+            Case &H76 ' 'v' verify IP, 12 bytes (verifyIpConnection)
                 r = Rep(cmd, b3, 12)
                 Array.Copy(unitIp.GetAddressBytes, 0, r, 4, 4)
                 Array.Copy(src.GetAddressBytes, 0, r, 8, 4)
@@ -111,7 +111,7 @@ Module EcuStandIn
             Case &H31 : Return EventCounters(b3)
             Case &HB ' read extra, 36 bytes: UIextraD(0..7), SIextraD(0..7); nothing is fed into them
                 Return Rep(cmd, b3, 36)
-            Case &H84 ' read diagnostic, 20 bytes (E:4817)
+            Case &H84 ' read diagnostic, 20 bytes (ReadDiagnostic)
                 r = Rep(cmd, b3, 20)
                 r(4) = &H20 : r(5) = &H20 : r(6) = &H17 : r(7) = 1
                 r(8) = CByte(If(logging, 3, 2)) : r(9) = 1
@@ -211,7 +211,7 @@ Module EcuStandIn
                 If logging Then StopLog() Else StartLog()
                 Return Ok(cmd, b3)
 
-            ' ---- firmware loader, processor 1 (L:539-671)
+            ' ---- firmware loader, processor 1 (frmLoad.EraseFlash to WriteFlashSetup)
             Case &H42 ' 'B' erase boot sector: no reply, the unit drops into its bootloader
                 bootMode = True
                 Return Nothing
@@ -231,7 +231,7 @@ Module EcuStandIn
                 r(4) = &HC0
                 Return r
 
-            ' ---- firmware loader, processor 2 (L:840-1097)
+            ' ---- firmware loader, processor 2 (frmLoad.SendP2Hello to SendLoadRecord)
             Case &H6E ' 'n' P2 hello
                 r = Rep(cmd, b3, 6)
                 r(4) = If(p2BootMode, Asc("B"), Asc("E")) : r(5) = Asc("2")

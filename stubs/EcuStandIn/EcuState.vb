@@ -26,7 +26,7 @@ Module EcuState
     Private ReadOnly DigitalMap() As Integer = {0, 85, 2, 30, 294, 5, 10, 401, 4, 2, 442, 1, 3, 504, 4}
     Private ReadOnly AnalogMap() As Integer = {0, 456, 24}
     Private ReadOnly TableMap() As Integer = {0, 299, 102}
-    ' ReadOther reads the cylinder type at 142, then the input and value words from 143 (E:2611-2628).
+    ' ReadOther reads the cylinder type at 142, then the input and value words from 143.
     Private ReadOnly CylinderMap() As Integer = {2, 143, 144, 0, 480, 1, 1, 142, 1}
     Private ReadOnly ExtraWordsMap() As Integer = {0, 102, 32}
 
@@ -52,7 +52,7 @@ Module EcuState
     Public Sub ApplyWrite(cmd As Integer, p() As Byte)
         Dim other() As Byte = cfg("other")
         Select Case cmd
-            Case 21 ' ignition map, [0..3] = load min/max, rpm min/max, cells load-major (E:2001)
+            Case 21 ' ignition map, [0..3] = load min/max, rpm min/max, cells load-major (WriteIgnitionArray)
                 Dim k As Integer = 4
                 For load As Integer = p(0) To p(1)
                     For rpm As Integer = p(2) To p(3)
@@ -60,16 +60,16 @@ Module EcuState
                         k += 1
                     Next
                 Next
-            Case 36 ' '$' swapped map: [0] selector, 650 cells (E:1340)
+            Case 36 ' '$' swapped map: [0] selector, 650 cells (WriteSwappedArrayAction)
                 Dim key As String = "swap" & p(0)
                 If Not cfg.ContainsKey(key) Then cfg(key) = New Byte(653) {}
                 Array.Copy(p, 1, cfg(key), 4, 650)
-            Case 23 ' extra array: [0-1] min, [2-3] max, then extra(min..max) (E:1950)
+            Case 23 ' extra array: [0-1] min, [2-3] max, then extra(min..max) (WriteExtraArray)
                 Dim lo As Integer = GetU(p, 0)
                 For i As Integer = lo To Math.Min(GetU(p, 2), 651)
                     cfg("extra")(4 + i) = p(4 + i - lo)
                 Next
-            Case 30 ' setup (E:2109); also feeds the starting, comp A and user array enables
+            Case 30 ' setup (WriteSetupBlock); also feeds the starting, comp A and user array enables
                 MapInto(p, other, SetupMap)
                 Dim st() As Byte = cfg("start")
                 st(5) = p(48) : st(6) = p(129) : st(7) = p(130) : st(8) = p(69) : st(9) = p(70)
@@ -84,14 +84,14 @@ Module EcuState
             Case 34 : MapInto(p, other, TableMap)
             Case &H53 : MapInto(p, other, CylinderMap)
             Case 44 : MapInto(p, other, ExtraWordsMap)
-            Case 43 ' '+' comp A: [0] idx, reply[4+m] = payload[1+m] (E:4100 / E:3963)
+            Case 43 ' '+' comp A: [0] idx, reply[4+m] = payload[1+m] (WriteCompA / ReadCompA)
                 Array.Copy(p, 1, cfg("compA" & (p(0) And 3)), 4, 89)
-            Case 81 ' 'Q' user arrays: [0] idx; kept in write order (E:4303 / E:4359)
+            Case 81 ' 'Q' user arrays: [0] idx; kept in write order (WriteUserArrays / ReadUserArrays)
                 If p(0) <= 2 Then Array.Copy(p, 1, cfg("user" & p(0)), 4, 79)
-            Case 38 ' '&' user data: the write's gap byte at 128 has no place in the read (E:2951 / E:2852)
+            Case 38 ' '&' user data: the write's gap byte at 128 has no place in the read (WriteUserData / ReadUserData)
                 Array.Copy(p, 0, cfg("userData"), 6, 128)
                 Array.Copy(p, 129, cfg("userData"), 134, 208)
-            Case 86 ' 'V' starting (E:4465 / E:4520)
+            Case 86 ' 'V' starting (writeStarting / readStarting)
                 Array.Copy(p, 0, cfg("start"), 5, 8)
                 other(53) = p(0)
             Case 92 : Array.Copy(p, 0, cfg("charge"), 5, 45)  ' '\' charge time
@@ -126,7 +126,7 @@ Module EcuState
             cfg("user" & i) = New Byte(199) {}
         Next
         ' The marker colours (extra 169-337) stay 0, marker #1 in every cell, as the program
-        ' encodes its InitData colours (encodeExtraArray E:1533).
+        ' encodes its InitData colours (encodeExtraArray).
         For i As Integer = 4 To 655
             If i < 4 + 169 Or i > 4 + 337 Then cfg("extra")(i) = &HFF
         Next
@@ -295,7 +295,7 @@ Module EcuState
         End If
     End Sub
 
-    ''' <summary>Event counters, 200 bytes (E:3771): fault counters 0, power-on count, hour meters (LE seconds).</summary>
+    ''' <summary>Event counters, 200 bytes (ReadEventCounters): fault counters 0, power-on count, hour meters (LE seconds).</summary>
     Public Function EventCounters(b3 As Byte) As Byte()
         Dim r(199) As Byte
         r(0) = &H50 : r(1) = &H45 : r(2) = &H31 : r(3) = b3
