@@ -104,7 +104,7 @@ Module EcuState
 
     ''' <summary>
     ''' Factory state: the blocks the program itself would write from its InitData defaults
-    ''' (src/frmGlobal.3.vb), pushed through ApplyWrite, plus an extra array of 0xFF (no
+    ''' (src/frmGlobal.InitData.vb), pushed through ApplyWrite, plus an extra array of 0xFF (no
     ''' password, blank info string) but for the marker colours.
     ''' </summary>
     Public Sub ResetDefaults()
