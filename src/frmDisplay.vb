@@ -672,6 +672,9 @@ Public Class frmDisplay
     End Sub
     Private Sub drawInputs(e As Graphics)
 
+        ' The lamps are painted straight onto the form in Paint, so anything that changes them
+        ' needs a Refresh.
+        If myDisplayIncludeDigital(myIndex) = False Then Exit Sub
 
         Dim brushYellow As New System.Drawing.SolidBrush(Color.Yellow)
         Dim brushRed As New System.Drawing.SolidBrush(Color.Red)
@@ -685,17 +688,6 @@ Public Class frmDisplay
         Dim columnNumber As Integer
         Dim displayStatus As Byte
 
-
-        ' The lamps are painted straight onto the form in Paint, so anything that changes them
-        ' needs a Refresh.
-        If myDisplayIncludeDigital(myIndex) = False Then
-            brushYellow.Dispose()
-            brushRed.Dispose()
-            brushGreen.Dispose()
-            penArrow.Dispose()
-            brushGray.Dispose()
-            Exit Sub
-        End If
 
         stringSize = e.MeasureString(myLabel(0).Text, myLabel(0).Font)
         ' The lamp diameter is the label text height / 1.4, centred vertically on the label. For

@@ -325,9 +325,8 @@ Public Class frmOutput
             Select Case frmGlobal.engineData.digitalOutputType(textBoxNumber \ 2)
 
                 Case frmGlobal.DIGITAL_OUTPUT_TYPE_MAP
-                    ' CInt rounds to the nearest integer, with halves going to the even number,
-                    ' and keeps the sign of negative values.
-                    myValue = CInt(frmGlobal.PressureToEcuUnits(singleValue))
+                    ' The Short keeps its sign in myValue, so a pressure below zero stays negative.
+                    myValue = frmGlobal.PressureToEcuUnits(singleValue)
 
                 Case frmGlobal.DIGITAL_OUTPUT_TYPE_TPS
                     myValue = CUShort(frmGlobal.PercentToEcuUnits(singleValue))
@@ -339,10 +338,10 @@ Public Class frmOutput
                     myValue = frmGlobal.VoltsToEcuUnits(singleValue, 22)
 
                 Case frmGlobal.DIGITAL_OUTPUT_TYPE_AIR
-                    myValue = CInt(frmGlobal.TemperatureToEcuUnits(singleValue))
+                    myValue = frmGlobal.TemperatureToEcuUnits(singleValue)
 
                 Case frmGlobal.DIGITAL_OUTPUT_TYPE_WATER
-                    myValue = CInt(frmGlobal.TemperatureToEcuUnits(singleValue))
+                    myValue = frmGlobal.TemperatureToEcuUnits(singleValue)
 
                 Case Else
                     myValue = CUShort(singleValue)
