@@ -388,21 +388,20 @@ Module frmEthernet
             End If
 
             If successFlag Then
-                ' ReadSwappedArrays picks its table from usingSecondaryTablesFlag, which only
-                ' decodeRealTime sets. At this point in the load that flag still holds its value
-                ' from any earlier real-time packet, or its initial value on a first connection.
-                successFlag = ReadSwappedArrays()
-
-                counter = counter + 1
-            End If
-
-            If successFlag Then
                 ' decodeRealTime scales lambda with engineData.lambdaStochRatio and user channels
                 ' with analogChannelCalRange. Those come from ReadOther and ReadUserData, so this
                 ' read must stay after both.
                 successFlag = ReadRealTimeData()
                 counter = counter + 1
 
+            End If
+
+            If successFlag Then
+                ' ReadSwappedArrays picks its table from usingSecondaryTablesFlag, which only
+                ' decodeRealTime sets, so it must stay after ReadRealTimeData.
+                successFlag = ReadSwappedArrays()
+
+                counter = counter + 1
             End If
 
             If successFlag Then
@@ -441,7 +440,7 @@ Module frmEthernet
             ' The number shown is how many steps were attempted, and the failing step is that
             ' number. 0 means ReadExtraArray failed, 2 is ReadVersion, 3 ReadOther, 4
             ' ReadUserData, 5 to 7 the three user arrays, 8 and 9 the two compensation tables, 10
-            ' the ignition map, 11 the swapped map, 12 real time, 13 starting, 14 charge time and
+            ' the ignition map, 11 real time, 12 the swapped map, 13 starting, 14 charge time and
             ' 15 digital input compensation. A full load leaves the counter at 15 and never shows
             ' this box.
             frmMain.myMsgBox("Load Fail! (" & counter.ToString & ")", myMsgBoxType.Critical)
@@ -733,7 +732,7 @@ Module frmEthernet
 
     ''' <summary>
     ''' Variant that waits for data to arrive before reading and retries Receive up to 11 times,
-    ''' pumping Windows messages between tries. It decodes only replies of exactly 256 bytes.
+    ''' pumping Windows messages between tries. It decodes only replies of exactly 600 bytes.
     ''' </summary>
     Public Function ReadRealTimeDataNew() As Boolean
 
@@ -806,12 +805,12 @@ Module frmEthernet
 
 
             If successFlag Then
-                If receiveBytes.Length = 256 Then
+                If receiveBytes.Length = 600 Then
                     Call decodeRealTime(receiveBytes)
 
                 Else
 
-                    If receiveBytes.Length > 256 Then
+                    If receiveBytes.Length > 600 Then
                         Debug.Print("Try to recover")
                         successFlag = True
                     Else
@@ -2536,7 +2535,7 @@ Module frmEthernet
 
                     '36 oil temp sensor channel - new
                     .oilTempSensorChannel = receiveBytes(index + 37)
-                    .oilPressureSensorType = receiveBytes(index + 38)
+                    .oilTempSensorType = receiveBytes(index + 38)
                     .oilPressureSensorChannel = receiveBytes(index + 39)
                     .fuelPressureSensorType = receiveBytes(index + 40)
                     .fuelPressureSensorChannel = receiveBytes(index + 41)

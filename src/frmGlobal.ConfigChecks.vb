@@ -650,7 +650,7 @@ Partial Module frmGlobal
                 ' Follows whatever unit SetupUnits last set, so run SetupUnits before converting.
                 myUnit = "(" & Trim(realTimeData.map.unit) & ")"
             Case LC_CHANNEL_MAF
-                rtn = GramsPerRevToEcuUnits(channelValue)
+                rtn = EcuUnitsToGramsPerRev(channelValue)
                 myFormat = "F1"
                 myUnit = "(g/rev)"
             Case LC_CHANNEL_RPM

@@ -1558,11 +1558,11 @@ Public Class frmSensor
             Dim myIndex As Integer
             myIndex = lambdaTypeCombo.SelectedIndex
             ' For types 0 and 1 the fixed calibration is set by updateLambda inside UpdateValues,
-            ' which runs after this write.
+            ' so the block is written after it.
             If engineData.lambdaSensorType <> myIndex Then
                 engineData.lambdaSensorType = myIndex
-                WriteSensorBlock()
                 UpdateValues()
+                WriteSensorBlock()
                 updateAllFormsWithLambdaUnits()
             End If
         End If

@@ -607,7 +607,14 @@ Public Class frmTables
         If Not Grid(index).myEscKeyPressedFlag Then
             Select Case index
                 Case 0
-                    default_value = frmGlobal.EcuUnitsToPercent(loadArrayNew(e.ColumnIndex))
+                    Select Case frmGlobal.engineData.loadType
+                        Case frmGlobal.LOAD_TYPE_MAP
+                            default_value = frmGlobal.EcuUnitsToPressure(loadArrayNew(e.ColumnIndex))
+                        Case frmGlobal.LOAD_TYPE_MAF
+                            default_value = frmGlobal.EcuUnitsToGramsPerRev(loadArrayNew(e.ColumnIndex))
+                        Case Else
+                            default_value = frmGlobal.EcuUnitsToPercent(loadArrayNew(e.ColumnIndex))
+                    End Select
                 Case 1
                     default_value = rpmArrayNew(e.ColumnIndex)
             End Select
@@ -822,21 +829,22 @@ Public Class frmTables
             If ecuValue < loadArrayNew(col + 1) And ecuValue > loadArrayNew(col - 1) Then validFlag = True
         End If
 
-        If validFlag Or overRideCheckFlag Then
-            Select Case frmGlobal.engineData.loadType
-                Case frmGlobal.LOAD_TYPE_MAP
-                    loadArrayNew(col) = ecuValue
-                    Grid(index)(col, 0).Value = Format(frmGlobal.EcuUnitsToPressure(loadArrayNew(col)), "F1")
-                Case frmGlobal.LOAD_TYPE_TPS
-                    loadArrayNew(col) = ecuValue
-                    Grid(index)(col, 0).Value = Format(frmGlobal.EcuUnitsToPercent(loadArrayNew(col)), "F1")
-                Case frmGlobal.LOAD_TYPE_MAF
-                    loadArrayNew(col) = ecuValue
-                    Grid(index)(col, 0).Value = Format(frmGlobal.EcuUnitsToGramsPerRev(loadArrayNew(col)), "F2")
-            End Select
-        Else
+        ' A rejected value stores the old one again, so the cell shows the stored value as well.
+        If Not (validFlag Or overRideCheckFlag) Then
             frmMain.myMsgBox("Values must be increasing", myMsgBoxType.Ok, False)
+            ecuValue = loadArrayNew(col)
         End If
+        Select Case frmGlobal.engineData.loadType
+            Case frmGlobal.LOAD_TYPE_MAP
+                loadArrayNew(col) = ecuValue
+                Grid(index)(col, 0).Value = Format(frmGlobal.EcuUnitsToPressure(loadArrayNew(col)), "F1")
+            Case frmGlobal.LOAD_TYPE_TPS
+                loadArrayNew(col) = ecuValue
+                Grid(index)(col, 0).Value = Format(frmGlobal.EcuUnitsToPercent(loadArrayNew(col)), "F1")
+            Case frmGlobal.LOAD_TYPE_MAF
+                loadArrayNew(col) = ecuValue
+                Grid(index)(col, 0).Value = Format(frmGlobal.EcuUnitsToGramsPerRev(loadArrayNew(col)), "F2")
+        End Select
     End Sub
 
     ''' <summary>

@@ -270,6 +270,7 @@ Public Class EngineJobsTests
         Dim tpsClosed As MyTextBox = Ui(Function() All(Of MyTextBox)(f.tpsFrame).First())
         Dim tempUnit As MyComboBox = Ui(Function() All(Of MyComboBox)(f.unitFrame)(1))
         Dim airCombos As List(Of MyComboBox) = Ui(Function() All(Of MyComboBox)(f.airFrame))
+        Dim oilTempType As MyComboBox = Ui(Function() All(Of MyComboBox)(f.oilTempFrame)(1))
         Dim calibrate As Button = Ui(Function() All(Of Button)(f.airFrame).Single())
         Dim oldTps As String = Ui(Function() tpsClosed.Text)
         Try
@@ -278,6 +279,7 @@ Public Class EngineJobsTests
                    tempUnit.SelectedIndex = 1
                    airCombos(0).SelectedIndex = 1
                    airCombos(1).SelectedIndex = 0
+                   oilTempType.SelectedIndex = 2
                End Sub)
             Assert.True(Ui(Function() calibrate.Visible And calibrate.Enabled))
             Dim dialog As frmSensor1 = OpenDialog(Of frmSensor1)(Sub() calibrate.PerformClick())
@@ -294,12 +296,12 @@ Public Class EngineJobsTests
             Ui(Sub()
                    engineData.tpsSensorMinVolts = 0 : engineData.systemTempType = 0
                    engineData.airTempSensorChannel = 0 : engineData.airTempSensorType = 1
-                   engineData.tempSensorResistance(0, 0) = 0
+                   engineData.tempSensorResistance(0, 0) = 0 : engineData.oilTempSensorType = 1
                End Sub)
             QuickFind()
             Ui(Sub()
-                   Assert.Equal({"0.40", "Temperature - " & myDegChar & "C", "Temperature Sensor #1", "User Defined"},
-                                {tpsClosed.Text, tempUnit.Text, airCombos(0).Text, airCombos(1).Text})
+                   Assert.Equal({"0.40", "Temperature - " & myDegChar & "C", "Temperature Sensor #1", "User Defined", "GM #2"},
+                                {tpsClosed.Text, tempUnit.Text, airCombos(0).Text, airCombos(1).Text, oilTempType.Text})
                    Assert.Equal({10000US, 4000US, 400US}, {engineData.tempSensorResistance(0, 0), engineData.tempSensorResistance(0, 1), engineData.tempSensorResistance(0, 2)})
                    Assert.Contains(All(Of Label)(f.airFrame), Function(l) l.Visible And l.Text.EndsWith("~ 4000 Ohms"))
                End Sub)
@@ -307,8 +309,32 @@ Public Class EngineJobsTests
             Ui(Sub()
                    airCombos(1).SelectedIndex = 1
                    airCombos(0).SelectedIndex = 0
+                   oilTempType.SelectedIndex = 1
                    tempUnit.SelectedIndex = 0
                    TypeInto(tpsClosed, oldTps)
+                   f.Close()
+               End Sub)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub LambdaTypeWithAFixedCalibrationWritesThatCalibration()
+        Ui(Sub() main.MenuSetupSensors.PerformClick())
+        Dim f As frmSensor = Ui(Function() Forms.frmSensor)
+        Dim combos As List(Of MyComboBox) = Ui(Function() All(Of MyComboBox)(All(Of MyFrameBox)(f).Single(Function(c) c.Text.StartsWith("Wideband"))))
+        Try
+            Ui(Sub()
+                   combos(0).SelectedIndex = 1                 ' Sensor #1
+                   combos(1).SelectedIndex = 1                 ' PE Wideband, 0.68 to 1.36
+                   engineData.lambda1Cal_0V = 0 : engineData.lambda1Cal_5V = 0
+                   frmEthernet.ReadOther()
+               End Sub)
+            Assert.Equal({CInt(VoltsToEcuUnits(0.68, 5)), CInt(VoltsToEcuUnits(1.36, 5))},
+                         Ui(Function() {CInt(engineData.lambda1Cal_0V), CInt(engineData.lambda1Cal_5V)}))
+        Finally
+            Ui(Sub()
+                   combos(1).SelectedIndex = 0
+                   combos(0).SelectedIndex = 0
                    f.Close()
                End Sub)
         End Try
@@ -445,15 +471,31 @@ Public Class EngineJobsTests
     End Sub
 
     <Fact>
-    Public Sub NonNumericLoadBreakpointKeepsTheStoredValue()
+    Public Sub NonNumericOrOutOfOrderLoadBreakpointKeepsTheStoredValue()
         Dim grids As List(Of MyOtherDataGridView) = OpenTables()
         Try
             Messages.Clear()
             Ui(Sub() EditCells(grids(0), "-", New Point(5, 0)))
             Assert.Empty(Messages)
             Assert.Equal("20.0", Ui(Function() grids(0)(5, 0).Value))
+            Ui(Sub() EditCells(grids(0), "90", New Point(5, 0)))
+            Assert.Equal({"Values must be increasing"}, Messages)
+            Assert.Equal("20.0", Ui(Function() grids(0)(5, 0).Value))
         Finally
             CloseTables("Do NOT apply the changes")
+        End Try
+        ' With MAP as the load, the fallback is the stored pressure.
+        Ui(Sub() engineData.loadType = LOAD_TYPE_MAP)
+        grids = OpenTables()
+        Try
+            Dim shown As Object = Ui(Function() grids(0)(5, 0).Value)
+            Messages.Clear()
+            Ui(Sub() EditCells(grids(0), "-", New Point(5, 0)))
+            Assert.Empty(Messages)
+            Assert.Equal(shown, Ui(Function() grids(0)(5, 0).Value))
+        Finally
+            CloseTables("Do NOT apply the changes")
+            Ui(Sub() engineData.loadType = LOAD_TYPE_TPS)
         End Try
     End Sub
 
